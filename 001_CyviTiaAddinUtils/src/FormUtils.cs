@@ -1,0 +1,213 @@
+using System;
+using System.Linq;
+using System.Drawing;
+using System.Windows.Forms;
+using CyviTia.AddinUtils.Forms;
+
+namespace CyviTia.AddinUtils
+{
+    public static class FormUtils
+    {
+        static FormUtils()
+        {
+        }
+
+        /// <summary>
+        /// Uses RegManger
+        /// </summary>
+        /// <param name="frm"></param>
+        public static void LoadSavedSizeAndPosition(Form frm)
+        {
+            // Each value is read separately. A missing height or width leaves the form's own size
+            // unchanged.
+            string prop = RegManager.Read(RegManager.RegKeyFormHeight);
+            if (!string.IsNullOrEmpty(prop))
+                frm.Height = System.Convert.ToInt32(prop);
+            string prop1 = RegManager.Read(RegManager.RegKeyFormLeft);
+            if (!string.IsNullOrEmpty(prop1))
+            {
+                int left = System.Convert.ToInt32(prop1);
+                // Negative coordinates, such as those left by a window on a monitor to the left,
+                // are pulled back to 0 so the form starts on screen. A missing value also gives 0.
+                if (left > -1)
+                    frm.Left = left;
+                else
+                    frm.Left = 0;
+            }            
+            else
+            {
+                frm.Left = 0;
+            }
+            string prop2 = RegManager.Read(RegManager.RegKeyFormTop);
+            if (!string.IsNullOrEmpty(prop2))
+            {
+                int top = System.Convert.ToInt32(prop2);
+                if (top > -1)
+                    frm.Top = top;
+                else
+                    frm.Top = 0;
+            }
+            else
+            {
+                frm.Top = 0;
+            }
+            string prop3 = RegManager.Read(RegManager.RegKeyFormWidth);
+            if (!string.IsNullOrEmpty(prop3))
+                frm.Width = System.Convert.ToInt32(prop3);
+            string prop4 = RegManager.Read(RegManager.RegKeyFormWindowState);
+            // A value not matching any state name, including a missing one, leaves WindowState as
+            // it was.
+            if (prop4 == "Normal")
+            {
+                frm.WindowState = FormWindowState.Normal;
+            }
+            else if (prop4 == "Minimized")
+            {
+                frm.WindowState = FormWindowState.Minimized;
+            }
+            else if (prop4 == FormWindowState.Maximized.ToString())
+            {
+                frm.WindowState = FormWindowState.Maximized;
+            }
+        }
+
+        /// <summary>
+        /// Saves from and left using RegManagerrr.
+        /// </summary>
+        /// <param name="frm"></param>
+        public static void SaveSizeAndPosition(Form frm)
+        {
+            // Saved as enum and integer strings, so LoadSavedSizeAndPosition can read them back.
+            RegManager.Write(RegManager.RegKeyFormHeight, frm.Height.ToString());
+            RegManager.Write(RegManager.RegKeyFormLeft, frm.Left.ToString());
+            RegManager.Write(RegManager.RegKeyFormTop, frm.Top.ToString());
+            RegManager.Write(RegManager.RegKeyFormWidth, frm.Width.ToString());
+            // If the form is closed while minimised or maximised, the saved bounds are the ones
+            // Windows reports for that state.
+            RegManager.Write(RegManager.RegKeyFormWindowState, frm.WindowState.ToString());
+        }
+
+        public static void DrawTabCtrlWithHorizontalTabCaptions(object sender, DrawItemEventArgs e, TabControl tabCtrl)
+        {
+            Graphics g = e.Graphics;
+            Brush _textBrush;
+
+            // Get the item from the collection.
+            TabPage _tabPage = tabCtrl.TabPages[e.Index];
+
+            // Get the real bounds for the tab rectangle.
+            Rectangle _tabBounds = tabCtrl.GetTabRect(e.Index);
+
+            // Only an exact Selected state counts, so a selected tab that also carries another
+            // flag such as Focus is drawn as unselected.
+            if (e.State == DrawItemState.Selected)
+            {
+
+                // Draw a different background color, and don't paint a focus rectangle.
+                _textBrush = new SolidBrush(Color.Black);
+                g.FillRectangle(Brushes.White, e.Bounds);
+            }
+            else
+            {
+                _textBrush = new System.Drawing.SolidBrush(Color.AntiqueWhite);
+                g.FillRectangle(Brushes.Gray, e.Bounds);
+            }
+
+            // Use our own font. Because we CAN.
+            Font _tabFont = new Font("Arial", (float)10.0, FontStyle.Bold, GraphicsUnit.Pixel);
+
+            // Draw string. Center the text.
+            StringFormat _stringFlags = new StringFormat();
+            _stringFlags.Alignment = StringAlignment.Center;
+            _stringFlags.LineAlignment = StringAlignment.Center;
+            // The text is centred on the whole tab, so an icon drawn afterwards at X+10 may
+            // overlap long captions.
+            g.DrawString(_tabPage.Text, _tabFont, _textBrush, _tabBounds, new StringFormat(_stringFlags));
+
+            // Image
+            if (tabCtrl.TabPages[e.Index].ImageIndex >= 0)
+            {
+                // An ImageIndex of zero or more requires tabCtrl.ImageList to be set, otherwise
+                // this line throws.
+                Image _tabImage = tabCtrl.ImageList.Images[tabCtrl.TabPages[e.Index].ImageIndex];
+                float imageLeft = _tabBounds.X + 10;
+                // Centres the image vertically. For example, a 16-pixel image in a 24-pixel tab at
+                // Y=2 is drawn at top 6.
+                float imageTop = (_tabBounds.Height - _tabImage.Height) / 2f + _tabBounds.Y;
+                e.Graphics.DrawImage(_tabImage, imageLeft, imageTop);
+            }
+        }
+
+        public static void CentreInParent(Control ctrl)
+        {
+            Control parent = ctrl.Parent;
+            // Centres horizontally only, and needs the control to already have a parent.
+            int newLeft = (parent.Width - ctrl.Width) / 2;
+            ctrl.Left = newLeft;
+        }
+
+        public static double ScreenMagnification(Form frm)
+        {
+            Graphics graphics = frm.CreateGraphics();
+            try
+            {
+                // Maps 96, 120, 144 and 192 DPI to 100%, 125%, 150% and 200%. Any other DPI
+                // returns 1.0.
+                if (graphics.DpiX == 96f)
+                {
+                    return 1.0;
+                }
+                else if (graphics.DpiX == 120f)
+                {
+                    return 1.25;
+                }
+                else if (graphics.DpiX == 144f)
+                {
+                    return 1.5;
+                }
+                else if (graphics.DpiX == 192f)
+                {
+                    return 2.0;
+                }
+                else return 1.0;
+            }
+            finally
+            {
+                graphics.Dispose();
+            }
+        }
+
+
+        /// <summary>
+        /// Formatted like MessageBox, but on a 535 pixel width message box with a label at the bottom for a hyperlink
+        /// Message is entirely code-defined.
+        /// </summary>
+        /// <param name="title"></param>
+        /// <param name="message"></param>
+        /// <param name="x"></param>
+        /// <param name="y"></param>
+        public static void MessageWithLink(string title, string message, string linkText, string linkURL, int x, int y)
+        {
+            frmMessageWithWebLink frm = new frmMessageWithWebLink();
+            frm.Text = title;
+            frm.txtMessage.Text = message;
+            frm.linkLabel1.Text = linkText;
+            frm.LinkURL = linkURL;
+            frm.StartPosition = FormStartPosition.Manual;
+            frm.TopMost = true;
+            // The position is applied only when x is greater than 0. Otherwise, with Manual start
+            // position, the form opens wherever its default location puts it.
+            if (x > 0)
+            {
+                frm.Top = y;
+                frm.Left = x;
+            }
+            // Modal, and TopMost keeps it in front of the host application window.
+            frm.ShowDialog();
+        }
+
+
+    }
+
+
+}

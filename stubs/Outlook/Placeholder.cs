@@ -1,1 +1,0 @@
-namespace Microsoft.Office.Interop.Outlook { public class Application { } }

@@ -52,7 +52,7 @@ namespace CyviTia.AddinUtils
                 do
                 {
                     // Release previous mail, if any
-                    if (mail != null) System.Runtime.InteropServices.Marshal.ReleaseComObject(mail);
+                    if (mail != null) if (System.Runtime.InteropServices.Marshal.IsComObject(mail)) System.Runtime.InteropServices.Marshal.ReleaseComObject(mail);
 
                     // FindNext continues the search started by Find on this same Items object, so
                     // InboxItems must not be replaced while looping.
@@ -73,8 +73,8 @@ namespace CyviTia.AddinUtils
             finally
             {
                 // clean up
-                if (InboxItems != null) System.Runtime.InteropServices.Marshal.ReleaseComObject(InboxItems);
-                if (inbox != null) System.Runtime.InteropServices.Marshal.ReleaseComObject(inbox);
+                if (InboxItems != null) if (System.Runtime.InteropServices.Marshal.IsComObject(InboxItems)) System.Runtime.InteropServices.Marshal.ReleaseComObject(InboxItems);
+                if (inbox != null) if (System.Runtime.InteropServices.Marshal.IsComObject(inbox)) System.Runtime.InteropServices.Marshal.ReleaseComObject(inbox);
             }
         }
 

@@ -88,7 +88,7 @@ namespace CyviTia.AddinUtils
         /// Sometimes useful, but long context text means this information is not accessible
         /// when users receive email notification of the error.</param>
         /// <param name="parameters">Details of the data item being worked on when the error occured.</param>
-        public static void Handle(Exception ex, string context, string parameters)
+        public static void Handle(Exception ex, string context = "", string parameters = "")
         {
             // Writes out the log first, so the log file attached to any report includes entries
             // made before this error.

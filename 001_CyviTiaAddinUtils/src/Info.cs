@@ -479,7 +479,7 @@ namespace CyviTia.AddinUtils
             {
                 // The entry comes from the Outlook COM object model and is released here, after
                 // every fallback that uses it has run.
-                if (usersAddressEntry != null) Marshal.ReleaseComObject(usersAddressEntry);
+                if (usersAddressEntry != null) if (Marshal.IsComObject(usersAddressEntry)) Marshal.ReleaseComObject(usersAddressEntry);
             }
         }
 
@@ -526,8 +526,8 @@ namespace CyviTia.AddinUtils
             }
             finally
             {
-                if (olCurrentUser != null) Marshal.ReleaseComObject(olCurrentUser);
-                if (ns != null) Marshal.ReleaseComObject(ns);
+                if (olCurrentUser != null) if (Marshal.IsComObject(olCurrentUser)) Marshal.ReleaseComObject(olCurrentUser);
+                if (ns != null) if (Marshal.IsComObject(ns)) Marshal.ReleaseComObject(ns);
             }
         }
 
@@ -562,7 +562,7 @@ namespace CyviTia.AddinUtils
             }
             finally
             {
-                if (olExchangeUser != null) Marshal.ReleaseComObject(olExchangeUser);
+                if (olExchangeUser != null) if (Marshal.IsComObject(olExchangeUser)) Marshal.ReleaseComObject(olExchangeUser);
             }
         }
 
@@ -715,9 +715,9 @@ namespace CyviTia.AddinUtils
             }
             finally
             {
-                if (olMail != null) Marshal.ReleaseComObject(olMail);
-                if (sentFolder != null) Marshal.ReleaseComObject(sentFolder);
-                if (ns != null) Marshal.ReleaseComObject(ns);
+                if (olMail != null) if (Marshal.IsComObject(olMail)) Marshal.ReleaseComObject(olMail);
+                if (sentFolder != null) if (Marshal.IsComObject(sentFolder)) Marshal.ReleaseComObject(sentFolder);
+                if (ns != null) if (Marshal.IsComObject(ns)) Marshal.ReleaseComObject(ns);
             }
         }
 
@@ -769,10 +769,10 @@ namespace CyviTia.AddinUtils
             } 
             finally
             {
-                if (olMail != null) Marshal.ReleaseComObject(olMail);
-                if (olNs != null) Marshal.ReleaseComObject(olNs);
-                if (inbox != null) Marshal.ReleaseComObject(inbox);
-                if (recip != null) Marshal.ReleaseComObject(recip);
+                if (olMail != null) if (Marshal.IsComObject(olMail)) Marshal.ReleaseComObject(olMail);
+                if (olNs != null) if (Marshal.IsComObject(olNs)) Marshal.ReleaseComObject(olNs);
+                if (inbox != null) if (Marshal.IsComObject(inbox)) Marshal.ReleaseComObject(inbox);
+                if (recip != null) if (Marshal.IsComObject(recip)) Marshal.ReleaseComObject(recip);
             }
         }
 
@@ -1102,7 +1102,7 @@ namespace CyviTia.AddinUtils
                         {
                             return exchangeUser.GetType().InvokeMember("PrimarySmtpAddress", BindingFlags.GetProperty, null, exchangeUser, new object[] { }).ToString();
                         }
-                        finally { Marshal.ReleaseComObject(exchangeUser); }
+                        finally { if (Marshal.IsComObject(exchangeUser)) Marshal.ReleaseComObject(exchangeUser); }
                 }
                 return String.Empty;
             }
@@ -1228,7 +1228,7 @@ namespace CyviTia.AddinUtils
                 }
                 finally
                 {
-                    Marshal.ReleaseComObject(adrBook);
+                    if (Marshal.IsComObject(adrBook)) Marshal.ReleaseComObject(adrBook);
                 }
             return smtpAddr;
         }
@@ -1286,7 +1286,7 @@ namespace CyviTia.AddinUtils
                             }
                             finally
                             {
-                                Marshal.ReleaseComObject(mapiSession);
+                                if (Marshal.IsComObject(mapiSession)) Marshal.ReleaseComObject(mapiSession);
                             }
                     }
                     finally

@@ -277,7 +277,7 @@ namespace CyviTia.AddinUtils
             return sb.ToString();
         }
 
-        public static void Error(Exception ex, string context, string parameters, bool messageShownToUser)
+        public static void Error(Exception ex, string context = "", string parameters = "", bool messageShownToUser = false)
         {
             string signature = string.Empty;
 

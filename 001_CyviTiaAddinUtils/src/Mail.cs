@@ -212,7 +212,7 @@ namespace CyviTia.AddinUtils
 
             // The collection is released only after the loop, because the loop still enumerates
             // it.
-            if (oAttachments != null) Marshal.ReleaseComObject(oAttachments);
+            if (oAttachments != null) if (Marshal.IsComObject(oAttachments)) Marshal.ReleaseComObject(oAttachments);
         }
 
 
@@ -310,7 +310,7 @@ namespace CyviTia.AddinUtils
             finally
             {
                 // Per Microsoft's guidelines, to prevent memory leaks.
-                if (oAttachments != null) Marshal.ReleaseComObject(oAttachments);
+                if (oAttachments != null) if (Marshal.IsComObject(oAttachments)) Marshal.ReleaseComObject(oAttachments);
             }
         }
         static public List<string> AttachmentDisplayNamesList(OL.MailItem oMail)
@@ -337,7 +337,7 @@ namespace CyviTia.AddinUtils
             finally
             {
                 // Per Microsoft's guidelines, to prevent memory leaks.
-                if (oAttachments != null) Marshal.ReleaseComObject(oAttachments);
+                if (oAttachments != null) if (Marshal.IsComObject(oAttachments)) Marshal.ReleaseComObject(oAttachments);
             }
 
             return lResult;
@@ -378,7 +378,7 @@ namespace CyviTia.AddinUtils
             finally
             {
                 // Per Microsoft's guidelines, to prevent memory leaks.
-                if (oAttachments != null) Marshal.ReleaseComObject(oAttachments);
+                if (oAttachments != null) if (Marshal.IsComObject(oAttachments)) Marshal.ReleaseComObject(oAttachments);
             }
 
             return strResult;

@@ -30,7 +30,7 @@ namespace CyviTia.AddinUtils
                 finally
                 {
                     if (explorer != null)
-                        Marshal.ReleaseComObject(explorer);
+                        if (Marshal.IsComObject(explorer)) Marshal.ReleaseComObject(explorer);
                 }
             }
         }
@@ -55,9 +55,9 @@ namespace CyviTia.AddinUtils
                 Log.Error(ex);
             }
             if (folder != null)
-                Marshal.ReleaseComObject(folder);
+                if (Marshal.IsComObject(folder)) Marshal.ReleaseComObject(folder);
             if (explorer != null)
-                Marshal.ReleaseComObject(explorer);
+                if (Marshal.IsComObject(explorer)) Marshal.ReleaseComObject(explorer);
             return currentFolder;
         }
 
@@ -85,9 +85,9 @@ namespace CyviTia.AddinUtils
                 Log.Error(ex);
             }
             if (folder != null)
-                Marshal.ReleaseComObject(folder);
+                if (Marshal.IsComObject(folder)) Marshal.ReleaseComObject(folder);
             if (explorer != null)
-                Marshal.ReleaseComObject(explorer);
+                if (Marshal.IsComObject(explorer)) Marshal.ReleaseComObject(explorer);
             // The result holds two lines, for example "Current folder: Inbox" followed by "Current
             // view: Compact".
             return "Current folder: " + currentFolder + Environment.NewLine + "Current view: " + currentView;
@@ -119,7 +119,7 @@ namespace CyviTia.AddinUtils
             finally
             {
                 if (ns != null)
-                    Marshal.ReleaseComObject(ns);
+                    if (Marshal.IsComObject(ns)) Marshal.ReleaseComObject(ns);
             }
         }
 
@@ -139,7 +139,7 @@ namespace CyviTia.AddinUtils
             finally
             {
                 if (ns != null)
-                    Marshal.ReleaseComObject(ns);
+                    if (Marshal.IsComObject(ns)) Marshal.ReleaseComObject(ns);
             }
         }
 
@@ -168,7 +168,7 @@ namespace CyviTia.AddinUtils
             finally
             {
                 if (ns != null)
-                    Marshal.ReleaseComObject(ns);
+                    if (Marshal.IsComObject(ns)) Marshal.ReleaseComObject(ns);
             }
         }
 
@@ -188,7 +188,7 @@ namespace CyviTia.AddinUtils
             finally
             {
                 if (ns != null)
-                    Marshal.ReleaseComObject(ns);
+                    if (Marshal.IsComObject(ns)) Marshal.ReleaseComObject(ns);
             }
         }
 
@@ -202,7 +202,7 @@ namespace CyviTia.AddinUtils
             var folder = CurrentFolder;
             itemType = folder.DefaultItemType;
             if (folder != null)
-                Marshal.ReleaseComObject(folder);
+                if (Marshal.IsComObject(folder)) Marshal.ReleaseComObject(folder);
             return (OlItemType)itemType;
         }
 
@@ -411,7 +411,7 @@ namespace CyviTia.AddinUtils
             finally
             {
                 if (folder != null)
-                    Marshal.ReleaseComObject(folder);
+                    if (Marshal.IsComObject(folder)) Marshal.ReleaseComObject(folder);
             }
         }
 
@@ -424,7 +424,7 @@ namespace CyviTia.AddinUtils
             var folder = CurrentFolder;
             Items items = folder.Items;
             if (folder != null)
-                Marshal.ReleaseComObject(folder);
+                if (Marshal.IsComObject(folder)) Marshal.ReleaseComObject(folder);
             return items;
         }
 
@@ -548,7 +548,7 @@ namespace CyviTia.AddinUtils
             finally
             {
                 if (folder != null)
-                    Marshal.ReleaseComObject(folder);
+                    if (Marshal.IsComObject(folder)) Marshal.ReleaseComObject(folder);
             }
         }
 
@@ -571,7 +571,7 @@ namespace CyviTia.AddinUtils
             finally
             {
                 if (folder != null)
-                    Marshal.ReleaseComObject(folder);
+                    if (Marshal.IsComObject(folder)) Marshal.ReleaseComObject(folder);
             }
         }
 
@@ -590,7 +590,7 @@ namespace CyviTia.AddinUtils
             finally
             {
                 if (folder != null)
-                    Marshal.ReleaseComObject(folder);
+                    if (Marshal.IsComObject(folder)) Marshal.ReleaseComObject(folder);
             }
         }
 
@@ -609,7 +609,7 @@ namespace CyviTia.AddinUtils
             finally
             {
                 if (folder != null)
-                    Marshal.ReleaseComObject(folder);
+                    if (Marshal.IsComObject(folder)) Marshal.ReleaseComObject(folder);
             }
         }
 
@@ -644,9 +644,9 @@ namespace CyviTia.AddinUtils
             finally
             {
                 if (view != null)
-                    Marshal.ReleaseComObject(view);
+                    if (Marshal.IsComObject(view)) Marshal.ReleaseComObject(view);
                 if (explorer != null)
-                    Marshal.ReleaseComObject(explorer);
+                    if (Marshal.IsComObject(explorer)) Marshal.ReleaseComObject(explorer);
             }
         }
 

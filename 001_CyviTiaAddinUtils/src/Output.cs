@@ -204,8 +204,7 @@ namespace CyviTia.AddinUtils
             try
             {
                 // Create a word document by taking the elements one at a time
-                Type wordType = Type.GetTypeFromCLSID(new Guid("000209FF-0000-0000-C000-000000000046"));
-                oWord = (Word.Application)Activator.CreateInstance(wordType);
+                oWord = new Word.Application();
 
                 FeedbackAndLog("Creating new Word document");
 
@@ -235,8 +234,8 @@ namespace CyviTia.AddinUtils
             {
                 // Release in the reverse order of creation: the document first, then the
                 // application that owns it.
-                if (oDoc != null) Marshal.ReleaseComObject(oDoc);
-                if (oWord != null) Marshal.ReleaseComObject(oWord);
+                if (oDoc != null) if (Marshal.IsComObject(oDoc)) Marshal.ReleaseComObject(oDoc);
+                if (oWord != null) if (Marshal.IsComObject(oWord)) Marshal.ReleaseComObject(oWord);
             }
         }
 
@@ -247,8 +246,7 @@ namespace CyviTia.AddinUtils
             try
             {
                 FeedbackAndLog("Creating Word application");
-                Type wordType = Type.GetTypeFromCLSID(new Guid("000209FF-0000-0000-C000-000000000046"));
-                oWord = (Word.Application)Activator.CreateInstance(wordType);
+                oWord = new Word.Application();
                 string outputFullName = UserSelectedOutputFolderPath + @"\" + Utils.GetFilenameWithoutIllegalCharacters(PfTOptions.SelectedTitleText + ".doc");
 
                 FeedbackAndLog("Creating new Word document: " + outputFullName);
@@ -284,11 +282,11 @@ namespace CyviTia.AddinUtils
             {
                 if (oDoc != null)
                 {
-                    Marshal.ReleaseComObject(oDoc);
+                    if (Marshal.IsComObject(oDoc)) Marshal.ReleaseComObject(oDoc);
                 }
                 if (oWord != null)
                 {
-                    Marshal.ReleaseComObject(oWord);
+                    if (Marshal.IsComObject(oWord)) Marshal.ReleaseComObject(oWord);
                 }
             }
         }
@@ -861,8 +859,7 @@ namespace CyviTia.AddinUtils
             if (PfTOptions.SelectedOutputType == PfTOptions.OutputType.Word || PfTOptions.SelectedOutputType == PfTOptions.OutputType.PDF)
             {
                 FeedbackAndLog("Creating Word object");
-                Type wordType = Type.GetTypeFromCLSID(new Guid("000209FF-0000-0000-C000-000000000046"));
-                return (Word.Application)Activator.CreateInstance(wordType);
+                return new Word.Application();
             }
             else return null;
         }
@@ -1036,7 +1033,7 @@ namespace CyviTia.AddinUtils
             }
             finally
             {
-                if (oDoc != null) Marshal.ReleaseComObject(oDoc);
+                if (oDoc != null) if (Marshal.IsComObject(oDoc)) Marshal.ReleaseComObject(oDoc);
             }
         }
 
@@ -1068,7 +1065,7 @@ namespace CyviTia.AddinUtils
             }
             finally
             {
-                if (oDoc != null) Marshal.ReleaseComObject(oDoc);
+                if (oDoc != null) if (Marshal.IsComObject(oDoc)) Marshal.ReleaseComObject(oDoc);
             }
         }
 
@@ -1122,7 +1119,7 @@ namespace CyviTia.AddinUtils
                     Log.Error(ex);
                     // A document that was added but could not be filled is released before
                     // returning null, so no Word reference is kept.
-                    if (oDoc != null) Marshal.ReleaseComObject(oDoc);
+                    if (oDoc != null) if (Marshal.IsComObject(oDoc)) Marshal.ReleaseComObject(oDoc);
                     return null;
                 }
             }

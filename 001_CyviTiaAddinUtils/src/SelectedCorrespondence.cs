@@ -6,6 +6,7 @@ namespace CyviTia.AddinUtils
     using System.IO;
     using System.Text;
     using System.Windows.Forms;
+    using Application = System.Windows.Forms.Application;
 
     /// <summary>
     /// Holds the state of one loading run in static fields; Process resets the counters and

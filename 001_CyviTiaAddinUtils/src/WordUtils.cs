@@ -22,7 +22,7 @@ namespace CyviTia.AddinUtils
             try
             {
                 //create instance of MS Word
-                oWord = (Application)Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("000209FF-0000-0000-C000-000000000046")));
+                oWord = new Application();
                 oWord.Visible = true;
 
                 //create new document
@@ -36,7 +36,7 @@ namespace CyviTia.AddinUtils
                 // it.
                 oPostsSorted.Range(ref _missing, ref _missing).Paste();
                 
-                var wordApp = (_Application)Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("000209FF-0000-0000-C000-000000000046")));
+                var wordApp = (_Application)new Application();
                 wordApp.Visible = false;
                 object _missingObj = System.Reflection.Missing.Value;
 
@@ -189,6 +189,26 @@ namespace CyviTia.AddinUtils
 
             returnString = draftName;
             return returnString;
+        }
+
+        /// <summary>
+        /// Gives every paragraph single line spacing and no space before or after, so the pages
+        /// made from HTML are as compact as the preview.
+        /// </summary>
+        public static Document DocumentWithSinglespacingAndSpaceBeforeAndAfterParagraphaRemoved(Document oDoc)
+        {
+            try
+            {
+                ParagraphFormat format = oDoc.Content.ParagraphFormat;
+                format.LineSpacingRule = WdLineSpacing.wdLineSpaceSingle;
+                format.SpaceBefore = 0;
+                format.SpaceAfter = 0;
+            }
+            catch (Exception ex)
+            {
+                Log.Error(ex);
+            }
+            return oDoc;
         }
 
         /// <summary>

@@ -898,7 +898,7 @@ namespace CyviTia.AddinUtils
                     {
                         Log.Error(ex, "", "Folder path: " + folderPath);
                     }
-                    if (oFldr != null) System.Runtime.InteropServices.Marshal.ReleaseComObject(oFldr);
+                    if (oFldr != null) if (System.Runtime.InteropServices.Marshal.IsComObject(oFldr)) System.Runtime.InteropServices.Marshal.ReleaseComObject(oFldr);
                 }
             }
         }
@@ -938,7 +938,7 @@ namespace CyviTia.AddinUtils
             }
             finally
             {
-                if (!(oNs == null)) System.Runtime.InteropServices.Marshal.ReleaseComObject(oNs);
+                if (!(oNs == null)) if (System.Runtime.InteropServices.Marshal.IsComObject(oNs)) System.Runtime.InteropServices.Marshal.ReleaseComObject(oNs);
                 oNs = null;
             }
             return olDummyMessage;

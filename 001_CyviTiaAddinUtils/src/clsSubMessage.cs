@@ -474,11 +474,11 @@ namespace CyviTia.AddinUtils
         {
 
             if (name.Contains("&lt"))
-                name = name.TrimmedToStartOfGivenCharacters("&lt");
+                name = name.TrimmedOfTextFromGivenCharacters("&lt");
             if (name.Contains("["))
-                name = name.TrimmedToStartOfGivenCharacters("[");
+                name = name.TrimmedOfTextFromGivenCharacters("[");
             if (name.Contains("Sent: "))
-                name = name.TrimmedToStartOfGivenCharacters("Sent: ");
+                name = name.TrimmedOfTextFromGivenCharacters("Sent: ");
 
             try
             {

@@ -107,6 +107,9 @@ namespace CyviTia.AddinUtils
             // Set before Hide so the caller sees OK instead of the Cancel default.
             DialogResult = DialogResult.OK;
             Hide();
+            EmailFinder.ExplorerSearch(lblSearch.Text);
+            if (chkAddInFolderColumn.Checked) OLViews.AddInFolderColumnToCurrentTableView();
+            else OLViews.RemoveInFolderColumnFromCurrentView();
         }
 
         private void btnHelp_Click(object sender, EventArgs e)

@@ -1,0 +1,50 @@
+using System;
+using Xunit;
+
+namespace CyviTia.AddinUtils.Tests
+{
+    public class MessageHeaderTests
+    {
+        static MessageHeaderTests()
+        {
+            DateUtils.Init();
+            MessageUtils.Init();
+        }
+
+        [Theory]
+        [InlineData("<p><b>From:</b> John Smith &lt;john@example.com&gt;<br><b>Sent:</b> Monday, 3 March 2014 10:15 AM<br><b>To:</b> Fred Bloggs; Ann Other &lt;ann@example.com&gt;<br><b>Subject:</b> Trial dates</p><p>See you then.</p>",
+            "John Smith", "Fred Bloggs; Ann Other")]
+        [InlineData("<p>From: John Smith Sent: Monday, 3 March 2014 10:15 To: Fred Bloggs Cc: Ann Other Subject: Trial dates</p><p>See you then.</p>",
+            "John Smith", "Fred Bloggs")]
+        [InlineData("<p>On Mon, 3 Mar 2014 at 10:15, John Smith &lt;john@example.com&gt; wrote:</p><p>See you then.</p>",
+            "John Smith", "")]
+        public void QuotedHeaderGivesSenderDateAndRecipients(string html, string sender, string sentTo)
+        {
+            var message = new clsSubMessage(html);
+            Assert.Equal(sender, message.SentBy);
+            Assert.Equal(new DateTime(2014, 3, 3, 10, 15, 0), message.SentOn);
+            Assert.Equal(sentTo, message.SentTo);
+        }
+
+        [Theory]
+        [InlineData("Sent: Monday To: Fred", "To: ", "ToStart", "To: Fred")]
+        [InlineData("Fred Cc: Ann", "Cc: ", "OfTextFrom", "Fred ")]
+        [InlineData("3 March 2014 10:15 AM (UTC)", " AM", "FromEnd", "3 March 2014 10:15 AM")]
+        [InlineData("Fred", "Cc: ", "OfTextFrom", "Fred")]
+        public void LinesAreCutAtTheGivenCharacters(string line, string characters, string cut, string expected)
+        {
+            string result = cut == "ToStart" ? line.TrimmedToStartOfGivenCharacters(characters)
+                : cut == "OfTextFrom" ? line.TrimmedOfTextFromGivenCharacters(characters)
+                : line.TrimmedFromEndOfGivenCharacters(characters);
+            Assert.Equal(expected, result);
+        }
+
+        [Theory]
+        [InlineData("<img src=\"cid:image001.png@01D3A2B4.5C6D7E80\" alt=\"logo\"", "image001.png")]
+        [InlineData("<IMG src=\"cid:SCAN.JPEG@01D3\"", "SCAN.JPEG")]
+        public void ImageFileNameIsReadFromContentId(string element, string fileName)
+        {
+            Assert.Equal(fileName, HTMLMessageSplitter.GetFilenameContainedInElement(element));
+        }
+    }
+}

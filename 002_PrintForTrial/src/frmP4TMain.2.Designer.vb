@@ -2,7 +2,7 @@ Partial Class frmP4TMain
     Inherits System.Windows.Forms.Form
 
     Friend WithEvents SaveFileDialog1 As System.Windows.Forms.SaveFileDialog
-    Friend WithEvents Correspondence As Correspondence
+    Friend WithEvents Correspondence As CyviTia.AddinUtils.DataSets.Correspondence
 
     Friend WithEvents ImageList32 As System.Windows.Forms.ImageList
     Friend WithEvents TabControl1 As System.Windows.Forms.TabControl

@@ -23,7 +23,7 @@ Partial Public Class frmP4TMain
 
 #Region "FORM EVENTS"
 
-    Private Sub frmP4TMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub frmP4TMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
             ' The wait cursor set here is reset only in the Finally block of frmP4TMain_Shown, on
             ' both the cancel and the normal path.
@@ -50,13 +50,13 @@ Partial Public Class frmP4TMain
     ''' block, so closing or showing the summary depends only on
     ''' SelectedCorrespondence.CancelProcess, not on the value of OK.
     ''' </summary>
-    Private Sub frmP4TMain_Shown(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub frmP4TMain_Shown(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Shown
         ' Also start everything off when form has finished loading
         Try
             SetControlsToReflectPfTOptions()
             ' Must run first, because the sender list, the binding source and the summary labels
             ' below all read dsCorrespondence after it has been filled.
-            Dim OK As Boolean = SelectedCorrespondence.Process(lblLoadingFeedback, HTMLMessageSplitter.SplitMethod.Default)
+            Dim OK As Boolean = SelectedCorrespondence.Process(lblLoadingFeedback, HTMLMessageSplitter.SplitMethod.ByText)
             If Not OK Then Exit Sub
             _SendFeedback = False
             ' A fresh list each time the form is shown. BuildListOfSenders fills it, and
@@ -346,19 +346,19 @@ Partial Public Class frmP4TMain
         ' menu item OR other living object clicked now show the correct help page
         Select Case TabControl1.SelectedTab.Name
             Case tabLoad.Name
-                PfTHelp.ShowWebPage(PfTHelp.WebPage.Start)
+                PfTHelp.ShowWebPage(PfTHelp.WebPage.Welcome)
             Case tabSenders.Name
-                PfTHelp.ShowWebPage(PfTHelp.WebPage.SelectSenders)
+                PfTHelp.ShowWebPage(PfTHelp.WebPage.Senders)
             Case tabMessagesTabs.Name
-                PfTHelp.ShowWebPage(PfTHelp.WebPage.SelectMessagesTabs)
+                PfTHelp.ShowWebPage(PfTHelp.WebPage.MessageTabs)
             Case tabMessagesGrid.Name
-                PfTHelp.ShowWebPage(PfTHelp.WebPage.SelectMessagesGrid)
+                PfTHelp.ShowWebPage(PfTHelp.WebPage.MessageGrid)
             Case tabLayout.Name
-                PfTHelp.ShowWebPage(PfTHelp.WebPage.LayoutTab)
+                PfTHelp.ShowWebPage(PfTHelp.WebPage.Layout)
             Case tabCoverPage.Name
-                PfTHelp.ShowWebPage(PfTHelp.WebPage.CoverPage)
+                PfTHelp.ShowWebPage(PfTHelp.WebPage.Cover)
             Case tabOutput.Name
-                PfTHelp.ShowWebPage(PfTHelp.WebPage.OutputTab)
+                PfTHelp.ShowWebPage(PfTHelp.WebPage.Output)
             Case tabPreview.Name
                 PfTHelp.ShowWebPage(PfTHelp.WebPage.Preview)
         End Select

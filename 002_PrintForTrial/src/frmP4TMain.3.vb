@@ -229,12 +229,12 @@ Partial Public Class frmP4TMain
         Me.Close()
     End Sub
 
-    Private Sub btnHelpsplitting_Click(sender As Object, e As EventArgs)
-        PfTHelp.ShowWebPage(PfTHelp.WebPage.VirtualMessages)
+    Private Sub btnHelpsplitting_Click(sender As Object, e As EventArgs) Handles btnHelpsplitting.Click
+        PfTHelp.ShowWebPage(PfTHelp.WebPage.SplittingMessages)
     End Sub
 
 
-    Private Sub RadButtonLicence_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub RadButtonLicence_Click(ByVal sender As Object, ByVal e As EventArgs) Handles RadButtonLicence.Click
         RequestLicenceRegistration()
     End Sub
 
@@ -707,7 +707,7 @@ Partial Public Class frmP4TMain
 
         txtUserDefinedIntro.Text = PfTOptions.UserDefinedIntro
 
-        If PfTOptions.SelectedIntroOption = PfTOptions.IntroOption.User Then
+        If PfTOptions.SelectedIntroOption = PfTOptions.IntroOption.UserDefined Then
             optUseUserDefinedIntroduction.Checked = True
         Else
             optUseDefaultIntroduction.Checked = True

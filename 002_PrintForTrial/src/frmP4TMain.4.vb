@@ -51,22 +51,22 @@ Partial Public Class frmP4TMain
     ''' <summary>
     ''' This is wired to all three radios, so it runs for the one being cleared and for the one
     ''' being set. It reads all three each time, so every run gives the same result, and if none is
-    ''' checked it falls back to DEFAULT.
+    ''' checked it falls back to Default.
     ''' </summary>
     Private Sub optChoiceForTitle_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles optUseEmailSubjectAsTitle.CheckedChanged, optUseDefaultTitle.CheckedChanged, optUserDefinedTitle.CheckedChanged
         If optUserDefinedTitle.Checked Then
-            PfTOptions.SelectedTitleOption = PfTOptions.TitleOption.USER_DEFINED
+            PfTOptions.SelectedTitleOption = PfTOptions.TitleOption.UserDefined
         ElseIf optUseEmailSubjectAsTitle.Checked Then
-            PfTOptions.SelectedTitleOption = PfTOptions.TitleOption.USE_EMAIL_NAME
+            PfTOptions.SelectedTitleOption = PfTOptions.TitleOption.SubjectOfEmail
         Else
-            PfTOptions.SelectedTitleOption = PfTOptions.TitleOption.DEFAULT
+            PfTOptions.SelectedTitleOption = PfTOptions.TitleOption.Default
         End If
 
         ' Don't fire ValueChanged for txtUserDefinedTitle as this will cause
         ' SetTitleToReflectOptionButtons to be called as the users title is extsored and 
         ' would overwrite UserDefinedTitle.
         ' Instead manually select the field
-        If PfTOptions.SelectedTitleOption = PfTOptions.TitleOption.USER_DEFINED Then
+        If PfTOptions.SelectedTitleOption = PfTOptions.TitleOption.UserDefined Then
             txtUserDefinedTitle.Select()
         End If
 
@@ -157,7 +157,7 @@ Partial Public Class frmP4TMain
     End Sub
 
     ' Cover table font size
-    Private Sub cmbCoverTableFontSize_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub cmbCoverTableFontSize_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles cmbCoverTableFontSize.SelectedIndexChanged
         PfTOptions.CoverTableFontSize = cmbCoverTableFontSize.Text
     End Sub
 
@@ -231,6 +231,7 @@ Partial Public Class frmP4TMain
 
     Private Sub SetFeedbackLabelToShowEvaluationStatusIfNecessary()
 
+        RadButtonLicence.Visible = Not oLicence.Licenced
         If oLicence.Licenced Then
             lblOutputFeedback.BackColor = Drawing.Color.Transparent
             lblOutputFeedback.Text = ""
@@ -311,7 +312,7 @@ Partial Public Class frmP4TMain
         If optMultipleDocuments.Checked = True Then
             chkCSV.Visible = True
             cmboCSV.Visible = chkCSV.Checked
-            PfTOptions.SelectedFileOrganisation = PfTOptions.FileOrganisation.MULTI_FILE
+            PfTOptions.SelectedFileOrganisation = PfTOptions.FileOrganisation.EachSelectedMessageInSeparateFile
             lblFileNameFormat.Visible = True
             cmboFileNameFormat.Visible = True
         Else
@@ -319,7 +320,7 @@ Partial Public Class frmP4TMain
             cmboCSV.Visible = False
             lblFileNameFormat.Visible = False
             cmboFileNameFormat.Visible = False
-            PfTOptions.SelectedFileOrganisation = PfTOptions.FileOrganisation.SINGLE_DOCUMENT
+            PfTOptions.SelectedFileOrganisation = PfTOptions.FileOrganisation.AllSelectedMessageInSingleFile
         End If
     End Sub
 
@@ -337,13 +338,13 @@ Partial Public Class frmP4TMain
 
         Select Case cmboCSV.SelectedItem.ToString
             Case Output.strSelectedMessagesWithAllAttachments
-                PfTOptions.SelectedCSVFilter = PfTOptions.CSVFilter.ALL_ATTACHMENTS
+                PfTOptions.SelectedCSVFilter = PfTOptions.CSVFilter.SelectedMessagesWithAllAttachments
 
             Case Output.strSelectedMessagesWithoutAttachments
-                PfTOptions.SelectedCSVFilter = PfTOptions.CSVFilter.NO_ATTACHMENTS
+                PfTOptions.SelectedCSVFilter = PfTOptions.CSVFilter.SelectedMessagesWithoutAttachments
 
             Case Output.strSelectedMessagesWithSelectedAttachments
-                PfTOptions.SelectedCSVFilter = PfTOptions.CSVFilter.SELECTED_ATTACHMENTS
+                PfTOptions.SelectedCSVFilter = PfTOptions.CSVFilter.SelectedMessagesWithSelectedAttachments
 
         End Select
 
@@ -393,17 +394,17 @@ Partial Public Class frmP4TMain
         Try
             If oLicence.PrintingAllowed Then
                 Select Case PfTOptions.SelectedOutputType
-                    Case (PfTOptions.OutputType.ENFORCED_FILE)
-                        Dim strFileName As String = Output.AsFile(HTMLBuilder.HTMLCustomisedDoc(), lblOutputFeedback)
+                    Case (PfTOptions.OutputType.HTML)
+                        Output.AsFile(HTMLBuilder.HTMLCustomisedDoc(), lblOutputFeedback)
                         ' The output is counted before the form may close, so the evaluation
                         ' counter and label are updated first.
                         FinalizeCallToOutput()
                         CloseFormIfAllowed()
 
-                    Case (PfTOptions.OutputType.BROWSER) ' preview
+                    Case (PfTOptions.OutputType.Preview) ' preview
                         SetBrowserText()
 
-                    Case (PfTOptions.OutputType.PRINTER)
+                    Case (PfTOptions.OutputType.Print)
                         blnDocumentCompletedFired = False
                         IfShowingPrintDialogKeepformOpenAfterPrinting()
 
@@ -424,7 +425,7 @@ Partial Public Class frmP4TMain
             Else
                 ' When printing is not allowed the preview still works, and every other output
                 ' type only shows the limit warning.
-                If PfTOptions.SelectedOutputType = PfTOptions.OutputType.BROWSER Then ' preview
+                If PfTOptions.SelectedOutputType = PfTOptions.OutputType.Preview Then ' preview
                     SetBrowserText()
                 Else
                     Output.WarnAboutOutputLimitationIfAppropriate()
@@ -464,7 +465,7 @@ Partial Public Class frmP4TMain
 
     Private Sub IfShowingPrintDialogKeepformOpenAfterPrinting()
         ' Showing the print dialog forces Keep form open on, so the form stays up after printing.
-        If PfTOptions.SelectedOutputType = PfTOptions.OutputType.PRINTER AndAlso chkShowPrintDialog.Checked Then
+        If PfTOptions.SelectedOutputType = PfTOptions.OutputType.Print AndAlso chkShowPrintDialog.Checked Then
             chkKeepFormOpen.Checked = True
         End If
     End Sub
@@ -485,7 +486,7 @@ Partial Public Class frmP4TMain
                     Throw New Exception("No document created. Please notify Midero Software")
                 End If
 
-                If PfTOptions.SelectedOutputType = PfTOptions.OutputType.PRINTER Then
+                If PfTOptions.SelectedOutputType = PfTOptions.OutputType.Print Then
                     Output.Print(objBrowser)
                 End If
 
@@ -514,7 +515,7 @@ Partial Public Class frmP4TMain
     ''' counter and then the feedback label.
     ''' </summary>
     Private Sub FinalizeCallToOutput()
-        If PfTOptions.SelectedOutputType <> PfTOptions.OutputType.BROWSER Then
+        If PfTOptions.SelectedOutputType <> PfTOptions.OutputType.Preview Then
             LogEvaluationPrints()
             SetFeedbackLabelToShowEvaluationStatusIfNecessary()
         End If
@@ -553,20 +554,20 @@ Partial Public Class frmP4TMain
         txtHeaderWord.Text = PfTOptions.HeaderWord()
 
         ' A stored format that is not one of these five leaves the combo text as it was.
-        Select Case PfTOptions.SelectedHeaderFormat.ToString
-            Case PfTOptions.FileNameFormatSenderNameDDMMYYYY
+        Select Case PfTOptions.SelectedHeaderFormat
+            Case PfTOptions.FileNameOption.SenderNameStandardShortDate
                 cmbHeaderFormat.Text = PfTOptions.FileNameFormatSenderNameDDMMYYYY
 
-            Case PfTOptions.FileNameFormatDDMMYYYYSenderName
+            Case PfTOptions.FileNameOption.StandardShortDateSenderName
                 cmbHeaderFormat.Text = PfTOptions.FileNameFormatDDMMYYYYSenderName
 
-            Case PfTOptions.FileNameFormatDDMMYYYYSenderNameToName
+            Case PfTOptions.FileNameOption.StandardShortDateSenderNameToName
                 cmbHeaderFormat.Text = PfTOptions.FileNameFormatDDMMYYYYSenderNameToName
 
-            Case PfTOptions.FileNameFormatYYYYMMDDSenderName
+            Case PfTOptions.FileNameOption.SortableDateSenderName
                 cmbHeaderFormat.Text = PfTOptions.FileNameFormatYYYYMMDDSenderName
 
-            Case PfTOptions.FileNameFormatYYYYMMDDSenderNameToName
+            Case PfTOptions.FileNameOption.SortableDateSenderNameToName
                 cmbHeaderFormat.Text = PfTOptions.FileNameFormatYYYYMMDDSenderNameToName
         End Select
 
@@ -582,11 +583,11 @@ Partial Public Class frmP4TMain
         chkCSV.Checked = PfTOptions.CreateCSVList
         cmboCSV.Text = PfTOptions.SelectedCSVFilter
 
-        If PfTOptions.SelectedFileOrganisation = PfTOptions.FileOrganisation.SINGLE_DOCUMENT Then
+        If PfTOptions.SelectedFileOrganisation = PfTOptions.FileOrganisation.AllSelectedMessageInSingleFile Then
             optSingleDocument.Checked = True
             chkCSV.Visible = False
             cmboCSV.Visible = False
-        ElseIf PfTOptions.SelectedFileOrganisation = PfTOptions.FileOrganisation.MULTI_FILE Then
+        ElseIf PfTOptions.SelectedFileOrganisation = PfTOptions.FileOrganisation.EachSelectedMessageInSeparateFile Then
             optMultipleDocuments.Checked = True
             chkCSV.Visible = True
 
@@ -620,24 +621,24 @@ Partial Public Class frmP4TMain
 
     Private Sub SetTextForBookmarkFormatComboBox()
         Select Case PfTOptions.SelectedBookmarkOption
-            Case PfTOptions.BookMarkOption.DDMMYYY
+            Case PfTOptions.BookMarkOption.DDMMYYYYSenderName
                 cmbBookmarkFormat.Text = PfTOptions.FileNameFormatDDMMYYYYSenderName
-            Case PfTOptions.BookMarkOption.SenderName
+            Case PfTOptions.BookMarkOption.SenderNameDDMMYYYY
                 cmbBookmarkFormat.Text = PfTOptions.FileNameFormatSenderNameDDMMYYYY
         End Select
     End Sub
 
     Private Sub SetTextForFileNameFormatComboBox()
         Select Case PfTOptions.SelectedFileNameFormatOption
-            Case PfTOptions.FileNameOption.DDMMYY_SENDER
+            Case PfTOptions.FileNameOption.SenderNameStandardShortDate
                 cmboFileNameFormat.Text = PfTOptions.FileNameFormatSenderNameDDMMYYYY
-            Case PfTOptions.FileNameOption.SENDER_DDMMYY
+            Case PfTOptions.FileNameOption.StandardShortDateSenderName
                 cmboFileNameFormat.Text = PfTOptions.FileNameFormatDDMMYYYYSenderName
-            Case PfTOptions.FileNameOption.SENDER_DDMMYY_TONAME
+            Case PfTOptions.FileNameOption.StandardShortDateSenderNameToName
                 cmboFileNameFormat.Text = PfTOptions.FileNameFormatDDMMYYYYSenderNameToName
-            Case PfTOptions.FileNameOption.YYYYMMDD_SENDER
-                cmboFileNameFormat.Text = PfTOptions.FileNameFormatDDMMYYYYSenderName
-            Case PfTOptions.FileNameOption.YYYYMMDD_SENDER_TONAME
+            Case PfTOptions.FileNameOption.SortableDateSenderName
+                cmboFileNameFormat.Text = PfTOptions.FileNameFormatYYYYMMDDSenderName
+            Case PfTOptions.FileNameOption.SortableDateSenderNameToName
                 cmboFileNameFormat.Text = PfTOptions.FileNameFormatYYYYMMDDSenderNameToName
         End Select
     End Sub

@@ -72,21 +72,21 @@ Partial Public Class frmP4TMain
     End Sub
 
     ''' <summary>
-    ''' Only an unlicensed run with a real output type can get NotAllowed. Both no output type and a
-    ''' licensed copy give OutsiderProduct.
+    ''' Only an unlicensed run with a real output type can get None. Both a preview (no button) and a
+    ''' licensed copy give Unlimited.
     ''' </summary>
     Private Function SetPrintingAllowedByLicence() As PfTOptions.OutputAllowed
 
-        If PfTOptions.SelectedOutputType = PfTOptions.OutputType.None Then
-            Return PfTOptions.OutputAllowed.OutsiderProduct
+        If PfTOptions.SelectedOutputType = PfTOptions.OutputType.Preview Then
+            Return PfTOptions.OutputAllowed.Unlimited
         Else
             If oLicence.Licenced = True Then
-                Return PfTOptions.OutputAllowed.OutsiderProduct
+                Return PfTOptions.OutputAllowed.Unlimited
             Else
                 If oLicence.PrintingAllowed = True Then
-                    Return PfTOptions.OutputAllowed.Allowed
+                    Return PfTOptions.OutputAllowed.Limited
                 Else
-                    Return PfTOptions.OutputAllowed.NotAllowed
+                    Return PfTOptions.OutputAllowed.None
                 End If
             End If
         End If
@@ -96,9 +96,9 @@ Partial Public Class frmP4TMain
     Private Function SetFileOrganisation() As PfTOptions.FileOrganisation
 
         If optSingleDocument.Checked Then
-            Return PfTOptions.FileOrganisation.singleFile
+            Return PfTOptions.FileOrganisation.AllSelectedMessageInSingleFile
         ElseIf optMultipleDocuments.Checked Then
-            Return PfTOptions.FileOrganisation.separateFiles
+            Return PfTOptions.FileOrganisation.EachSelectedMessageInSeparateFile
         Else
             Return String.Empty
         End If
@@ -108,10 +108,10 @@ Partial Public Class frmP4TMain
     Private Function SetIntroduction() As String
 
         If optUseDefaultIntroduction.Checked Then
-            PfTOptions.SelectedIntroOption = PfTOptions.IntroOption.usedefault
+            PfTOptions.SelectedIntroOption = PfTOptions.IntroOption.Default
             Return lblDefaultIntro.Text
         ElseIf optUseUserDefinedIntroduction.Checked Then
-            PfTOptions.SelectedIntroOption = PfTOptions.IntroOption.userDefined
+            PfTOptions.SelectedIntroOption = PfTOptions.IntroOption.UserDefined
             Return Me.txtUserDefinedIntro.Text
         Else
             Return String.Empty
@@ -121,30 +121,30 @@ Partial Public Class frmP4TMain
 
     ''' <summary>
     ''' Buttons are matched by their Name, so renaming a button in the designer still works. Any
-    ''' other sender gives None.
+    ''' other sender gives Preview.
     ''' </summary>
     Private Function SetOutputType(ByVal sender As Object) As PfTOptions.OutputType
 
         If sender Is Nothing Then
-            Return (PfTOptions.OutputType.None)
+            Return (PfTOptions.OutputType.Preview)
         End If
 
         Select Case CType(sender, Button).Name
 
             Case btnHTML.Name
-                Return (PfTOptions.OutputType.browser)
+                Return (PfTOptions.OutputType.HTML)
 
             Case btnPDF.Name
-                Return (PfTOptions.OutputType.reader)
+                Return (PfTOptions.OutputType.PDF)
 
             Case btnWord.Name
-                Return (PfTOptions.OutputType.word)
+                Return (PfTOptions.OutputType.Word)
 
             Case btnPrint.Name
-                Return (PfTOptions.OutputType.printer)
+                Return (PfTOptions.OutputType.Print)
 
             Case Else
-                Return (PfTOptions.OutputType.None)
+                Return (PfTOptions.OutputType.Preview)
         End Select
 
     End Function
@@ -153,17 +153,17 @@ Partial Public Class frmP4TMain
 
         If optUseDefaultTitle.Checked Then
 
-            PfTOptions.SelectedTitleOption = PfTOptions.TitleOption.useDefault
+            PfTOptions.SelectedTitleOption = PfTOptions.TitleOption.Default
             Return lblDefaultTitle.Text
 
         ElseIf optUseEmailSubjectAsTitle.Checked Then
 
-            PfTOptions.SelectedTitleOption = PfTOptions.TitleOption.useEmailSubject
+            PfTOptions.SelectedTitleOption = PfTOptions.TitleOption.SubjectOfEmail
             Return lblEmailSubject.Text
 
         ElseIf optUserDefinedTitle.Checked Then
 
-            PfTOptions.SelectedTitleOption = PfTOptions.TitleOption.useUserDefined
+            PfTOptions.SelectedTitleOption = PfTOptions.TitleOption.UserDefined
             Return Me.txtUserDefinedTitle.Text
 
         Else
@@ -198,16 +198,16 @@ Partial Public Class frmP4TMain
 
         Select Case cmbHeaderFormat.Text
             Case PfTOptions.FileNameFormatSenderNameDDMMYYYY
-                Return PfTOptions.FileNameOption.SenderNameDDMMYYYY
+                Return PfTOptions.FileNameOption.SenderNameStandardShortDate
             Case PfTOptions.FileNameFormatDDMMYYYYSenderName
-                Return PfTOptions.FileNameOption.DDMMYYYYSenderName
+                Return PfTOptions.FileNameOption.StandardShortDateSenderName
             Case PfTOptions.FileNameFormatDDMMYYYYSenderNameToName
-                Return PfTOptions.FileNameOption.DDMMYYYYSenderNameToName
+                Return PfTOptions.FileNameOption.StandardShortDateSenderNameToName
             Case PfTOptions.FileNameFormatYYYYMMDDSenderName
-                Return PfTOptions.FileNameOption.YYYYMMDDSenderName
+                Return PfTOptions.FileNameOption.SortableDateSenderName
             Case Else
                 cmbHeaderFormat.Text = PfTOptions.FileNameFormatYYYYMMDDSenderNameToName
-                Return PfTOptions.FileNameOption.YYYYMMDDSenderNameToName
+                Return PfTOptions.FileNameOption.SortableDateSenderNameToName
         End Select
 
     End Function
@@ -216,15 +216,15 @@ Partial Public Class frmP4TMain
 
         Select Case cmboFileNameFormat.Text
             Case PfTOptions.FileNameFormatSenderNameDDMMYYYY
-                Return PfTOptions.FileNameOption.SenderNameDDMMYYYY
+                Return PfTOptions.FileNameOption.SenderNameStandardShortDate
             Case PfTOptions.FileNameFormatDDMMYYYYSenderName
-                Return PfTOptions.FileNameOption.DDMMYYYYSenderName
+                Return PfTOptions.FileNameOption.StandardShortDateSenderName
             Case PfTOptions.FileNameFormatDDMMYYYYSenderNameToName
-                Return PfTOptions.FileNameOption.DDMMYYYYSenderNameToName
+                Return PfTOptions.FileNameOption.StandardShortDateSenderNameToName
             Case PfTOptions.FileNameFormatYYYYMMDDSenderName
-                Return PfTOptions.FileNameOption.YYYYMMDDSenderName
+                Return PfTOptions.FileNameOption.SortableDateSenderName
             Case PfTOptions.FileNameFormatYYYYMMDDSenderNameToName
-                Return PfTOptions.FileNameOption.YYYYMMDDSenderNameToName
+                Return PfTOptions.FileNameOption.SortableDateSenderNameToName
         End Select
 
     End Function
@@ -234,7 +234,7 @@ Partial Public Class frmP4TMain
     ''' blnRejected is False. Closing then runs the save and restore steps in FormClosing.
     ''' </summary>
     Private Sub CloseFormIfAllowed()
-        If PfTOptions.SelectedOutputType <> PfTOptions.OutputType.None _
+        If PfTOptions.SelectedOutputType <> PfTOptions.OutputType.Preview _
                 AndAlso chkKeepFormOpen.Checked = False _
                 AndAlso blnRejected = False Then
             Me.Close()
@@ -247,8 +247,8 @@ Partial Public Class frmP4TMain
     ''' back to their earlier values, which can happen before a queued print job has used them.
     ''' </summary>
     Private Sub Print4TrialTabbedRadForm_FormClosing(ByVal sender As System.Object, _
-    ByVal e As System.Windows.Forms.FormClosingEventArgs)
-        If PfTOptions.SelectedOutputType = PfTOptions.OutputType.printer Then
+    ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
+        If PfTOptions.SelectedOutputType = PfTOptions.OutputType.Print Then
             Dim mb As New System.Text.StringBuilder
             mb.AppendLine("Please do not close this window until your print job has completed.")
             mb.AppendLine()
@@ -264,8 +264,8 @@ Partial Public Class frmP4TMain
             End If
         End If
 
-        ' Passing Nothing records the output type as None, so the licence result stored on closing
-        ' is OutsiderProduct whatever the licence state.
+        ' Passing Nothing records the output type as Preview, so the licence result stored on closing
+        ' is Unlimited whatever the licence state.
         SetOptionsFromControls(Nothing)
         ' The options are read from the controls and saved before the printer and browser settings
         ' are restored.

@@ -61,7 +61,7 @@ Partial Class frmP4TMain
         Me.SortingColumn = New System.Windows.Forms.DataGridViewTextBoxColumn()
         Me.MessageIDDataGridViewTextBoxColumn = New System.Windows.Forms.DataGridViewTextBoxColumn()
         Me.CorrespondenceBindingSource = New System.Windows.Forms.BindingSource(Me.components)
-        Me.Correspondence = New PrintForTrial.Correspondence()
+        Me.Correspondence = New CyviTia.AddinUtils.DataSets.Correspondence()
         Me.Panel14 = New System.Windows.Forms.Panel()
         Me.btnAttachments = New System.Windows.Forms.Button()
         Me.btnAll = New System.Windows.Forms.Button()
@@ -155,6 +155,8 @@ Partial Class frmP4TMain
         Me.btnCopy = New System.Windows.Forms.Button()
         Me.Panel2 = New System.Windows.Forms.Panel()
         Me.chkTabsOnLeft = New System.Windows.Forms.CheckBox()
+        Me.btnHelpsplitting = New System.Windows.Forms.Button()
+        Me.RadButtonLicence = New System.Windows.Forms.Button()
         Me.TabControl1.SuspendLayout()
         Me.tabLoad.SuspendLayout()
         Me.grpCorrespondenceOverview.SuspendLayout()
@@ -237,6 +239,7 @@ Partial Class frmP4TMain
         Me.tabLoad.Controls.Add(Me.Label3)
         Me.tabLoad.Controls.Add(Me.grpCorrespondenceOverview)
         Me.tabLoad.Controls.Add(Me.lblCover)
+        Me.tabLoad.Controls.Add(Me.btnHelpsplitting)
         Me.tabLoad.Location = New System.Drawing.Point(254, 4)
         Me.tabLoad.Name = "tabLoad"
         Me.tabLoad.Padding = New System.Windows.Forms.Padding(10, 3, 10, 10)
@@ -1566,6 +1569,7 @@ Partial Class frmP4TMain
         Me.tabOutput.Controls.Add(Me.Label5)
         Me.tabOutput.Controls.Add(Me.Label4)
         Me.tabOutput.Controls.Add(Me.WebBrowserForPrinting)
+        Me.tabOutput.Controls.Add(Me.RadButtonLicence)
         Me.tabOutput.ImageIndex = 1
         Me.tabOutput.Location = New System.Drawing.Point(254, 4)
         Me.tabOutput.Name = "tabOutput"
@@ -1890,6 +1894,25 @@ Partial Class frmP4TMain
         Me.chkTabsOnLeft.Text = "Tabs on left"
         Me.chkTabsOnLeft.UseVisualStyleBackColor = True
         '
+        'btnHelpsplitting
+        '
+        Me.btnHelpsplitting.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.btnHelpsplitting.Location = New System.Drawing.Point(560, 18)
+        Me.btnHelpsplitting.Name = "btnHelpsplitting"
+        Me.btnHelpsplitting.Size = New System.Drawing.Size(216, 28)
+        Me.btnHelpsplitting.TabIndex = 20
+        Me.btnHelpsplitting.Text = "How messages are split"
+        Me.btnHelpsplitting.UseVisualStyleBackColor = True
+        '
+        'RadButtonLicence
+        '
+        Me.RadButtonLicence.Location = New System.Drawing.Point(9, 445)
+        Me.RadButtonLicence.Name = "RadButtonLicence"
+        Me.RadButtonLicence.Size = New System.Drawing.Size(100, 35)
+        Me.RadButtonLicence.TabIndex = 63
+        Me.RadButtonLicence.Text = "&Register"
+        Me.RadButtonLicence.UseVisualStyleBackColor = True
+        '
         'frmP4TMain
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(96.0!, 96.0!)
@@ -1955,5 +1978,7 @@ Partial Class frmP4TMain
         Me.ResumeLayout(False)
 
     End Sub
+    Friend WithEvents btnHelpsplitting As System.Windows.Forms.Button
+    Friend WithEvents RadButtonLicence As System.Windows.Forms.Button
 
 End Class

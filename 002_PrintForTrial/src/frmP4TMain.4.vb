@@ -541,6 +541,7 @@ Partial Public Class frmP4TMain
     Private Sub SetControlsToReflectPfTOptions()
         ' Saved options are loaded from the registry before any control is set from them.
         PfTOptions.ReadFromRegistry()
+        PfTOptions.SetProcessOptionsToDefaultFirstTimePerSession()
 
         ' tab Content
         chkCoverPage2.Checked = PfTOptions.IncludeCoverPageInOutput()

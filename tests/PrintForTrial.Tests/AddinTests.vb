@@ -65,11 +65,12 @@ Public Class AddinTests
     <Fact>
     Public Sub RibbonCommandLoadsTheSelectedEmails()
         app.Select(inbox)
+        RegManager.Write(PfTOptions.RegKeyProcessAppendedMessages, "True")
         Using closer As New DialogCloser()
             Dim frm = OpenForm()
             Assert.Equal("Number of emails selected:", frm.lblSummary1.Text)
             Assert.Equal("3", frm.lblSummary1a.Text)
-            Assert.Equal(SelectedCorrespondence.dsCorrespondence.CountSummary, frm.lblSummary2a.Text)
+            Assert.Equal("4 messages (1 appended) and 1 attachment", frm.lblSummary2a.Text)
             Assert.Contains("Loading and intial processing complete.", closer.Titles)
         End Using
     End Sub

@@ -48,7 +48,7 @@ namespace CyviTia.AddinUtils.DataSets
         {
             int id = ++lastMessageID;
             var message = Messages.AddRow(id, mail.SenderName, mail.To, mail.Subject, mail.SentOn);
-            message.HTMLBody = Mail.TidyBody(html, true);
+            message.HTMLBody = HTMLBuilder.GetEmailProperties(mail) + Mail.TidyBody(html, true);
             message.PlainTextBody = MessagePlainTextBody.WithoutHeadings(html);
             message.HtmlBeforeBody = HTMLMessageSplitter.HtmlEverythingNeededBeforeBody;
             message.HtmlAfterBody = HTMLMessageSplitter.HtmlEverythingNeededAfterBody;
@@ -65,6 +65,7 @@ namespace CyviTia.AddinUtils.DataSets
                 row.PlainTextBody = path;
                 row.Selected = HasExtension(fileName, SelectedByDefault);
             }
+            Renumber();
         }
 
         /// <summary>
@@ -86,6 +87,7 @@ namespace CyviTia.AddinUtils.DataSets
             row.PlainTextBody = subMessage.BodyText;
             row.HtmlBeforeBody = HTMLMessageSplitter.HtmlEverythingNeededBeforeBody;
             row.HtmlAfterBody = HTMLMessageSplitter.HtmlEverythingNeededAfterBody;
+            Renumber();
             return true;
         }
 
@@ -97,17 +99,26 @@ namespace CyviTia.AddinUtils.DataSets
         public bool SelectedMessagesOnly { set { selectedMessagesOnly = value; } }
 
         /// <summary>
-        /// Rows in order of SentOn (an email's attachments after its message). Messages are
-        /// numbered from 1 in that order, whatever is selected; attachment rows have no number.
+        /// Rows in order of SentOn (an email's attachments after its message), numbered again
+        /// first in case a date was changed.
         /// </summary>
         public DataView SortedMessagesDataView()
+        {
+            Renumber();
+            return new DataView(Messages, selectedMessagesOnly ? "[Selected]=true" : string.Empty, "[SentOn] ASC", DataViewRowState.CurrentRows);
+        }
+
+        /// <summary>
+        /// Messages are numbered from 1 in order of SentOn, whatever is selected; attachment rows
+        /// have no number.
+        /// </summary>
+        private void Renumber()
         {
             int number = 0;
             foreach (DataRowView row in new DataView(Messages, string.Empty, "[SentOn] ASC", DataViewRowState.CurrentRows))
             {
                 if (!IsAttachment((MessagesRow)row.Row) && !Equals(row["Number"], ++number)) row["Number"] = number;
             }
-            return new DataView(Messages, selectedMessagesOnly ? "[Selected]=true" : string.Empty, "[SentOn] ASC", DataViewRowState.CurrentRows);
         }
 
         public DataRowView LastSortedMessage
@@ -166,7 +177,7 @@ namespace CyviTia.AddinUtils.DataSets
 
         public string SelectedMessageNumbers
         {
-            get { return "Selected messages: " + string.Join(", ", MessageRows.Where(m => m.Selected).Select(m => m["Number"])); }
+            get { return "Selected messages: " + string.Join(", ", from DataRowView m in SortedMessagesDataView() where (bool)m["Selected"] && m["Number"] != DBNull.Value select m["Number"]); }
         }
 
         public string CountSummary

@@ -500,7 +500,7 @@ Partial Public Class frmP4TMain
             CorrespondenceBindingSource.Sort = ""
         Else
             chkAllowEditing.Visible = True
-            CorrespondenceBindingSource.Sort = "[SentOn] ASC"
+            CorrespondenceBindingSource.Sort = "SentOn ASC"
 
         End If
 

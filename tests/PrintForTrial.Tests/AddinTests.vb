@@ -6,9 +6,9 @@ Imports Outlook = Microsoft.Office.Interop.Outlook
 Public Class AddinTests
     Implements IDisposable
 
-    Private ReadOnly addin As New AddinModule()
-    Private ReadOnly app As Outlook.Application = SampleOutlook.Start()
-    Private ReadOnly inbox As Outlook.MailItem() = app.GetNamespace("MAPI").GetDefaultFolder(Outlook.OlDefaultFolders.olFolderInbox).Items.Cast(Of Outlook.MailItem)().ToArray()
+    Friend ReadOnly addin As New AddinModule()
+    Friend ReadOnly app As Outlook.Application = SampleOutlook.Start()
+    Friend ReadOnly inbox As Outlook.MailItem() = app.GetNamespace("MAPI").GetDefaultFolder(Outlook.OlDefaultFolders.olFolderInbox).Items.Cast(Of Outlook.MailItem)().ToArray()
     Private ReadOnly forms As New List(Of Form)
 
     Public Sub New()
@@ -27,14 +27,14 @@ Public Class AddinTests
     ''' <summary>
     ''' Runs the ribbon command and lets the form load the selected emails.
     ''' </summary>
-    Private Function OpenForm() As frmP4TMain
+    Friend Function OpenForm() As frmP4TMain
         Dim frm As frmP4TMain = addin.OnPrintForTrialClick()
         forms.Add(frm)
         Pump(Function() frm.grpCorrespondenceOverview.Visible OrElse frm.IsDisposed)
         Return frm
     End Function
 
-    Private Shared Sub Pump(done As Func(Of Boolean))
+    Friend Shared Sub Pump(done As Func(Of Boolean))
         Dim until As Date = Date.Now.AddSeconds(20)
         Do Until done() OrElse Date.Now > until
             Application.DoEvents()
@@ -45,11 +45,11 @@ Public Class AddinTests
     ''' <summary>
     ''' Raises a button's Click as a user's click would, wherever its tab is.
     ''' </summary>
-    Private Shared Sub ClickOn(btn As Button)
+    Friend Shared Sub ClickOn(btn As Control)
         GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(btn, {EventArgs.Empty})
     End Sub
 
-    Private Shared Function Messages() As IEnumerable(Of DataSets.Correspondence.MessagesRow)
+    Friend Shared Function Messages() As IEnumerable(Of DataSets.Correspondence.MessagesRow)
         Return SelectedCorrespondence.dsCorrespondence.Messages.Where(Function(m) Not m._To.StartsWith("Attachment"))
     End Function
 

@@ -284,7 +284,7 @@ namespace CyviTia.AddinUtils
                 // required because a BOOKMARK element cannot
                 // be a standalone element in an OUTLOOK HTML BODY apparently
 
-                sbCurrentDoc.Append(@"<P " + strPageHeaderStyle + @"> ");
+                sbCurrentDoc.Append(@"<P " + strPageHeaderStyle + (strPageHeaderStyle.Length > 0 ? "\"" : "") + @"> ");
                 sbCurrentDoc.Append(" <A " + strBookMarkName + @"></A>");
                 sbCurrentDoc.Append(@"</P>");
             }

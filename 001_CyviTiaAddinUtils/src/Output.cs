@@ -105,7 +105,6 @@ namespace CyviTia.AddinUtils
             // perhaps a cover 
             int evalsUsedCount = RegManager.IntFromRegValue(RegManager.RegKeyEvalsUsed);
             evalsUsedCount++;
-            RegManager.Write(RegManager.RegKeyEvalsUsed, evalsUsedCount.ToString());
 
             StringBuilder sb = new StringBuilder();
             sb.AppendLine("You have used " + evalsUsedCount.ToString() + " of your 10 prints or outputs to file.");
@@ -146,6 +145,7 @@ namespace CyviTia.AddinUtils
                 // Runs only after a folder was chosen. Declining to delete leaves existing files
                 // in place, and they may then clash with new names.
                 CheckFolderForFilesAndOfferUserChanceToDeleteThem();
+                TempWorkingFolderPath = UserSelectedOutputFolderPath;
                 return true;
             }
         }
@@ -413,7 +413,7 @@ namespace CyviTia.AddinUtils
             string last = string.Empty;
             string second = string.Empty;
 
-            if (messageText.ToLower().Contains("<B>Attachments"))
+            if (messageText.Contains("<B>Attachments"))
             {
                 // Attachment names are in a string between '<B>Attachment' and '<BR/>'
                 int startPoint = messageText.IndexOf("<B>Attachments:") + 24;
@@ -741,9 +741,7 @@ namespace CyviTia.AddinUtils
                         break;
 
                     case PfTOptions.CSVFilter.SelectedMessagesWithSelectedAttachments:
-                        // With this filter, every message row is listed whether or not it is
-                        // selected. Attachment rows are listed only when selected.
-                        if (!drvMessage["To"].ToString().StartsWith("Attachment"))
+                        if ((bool)drvMessage["Selected"] && !drvMessage["To"].ToString().StartsWith("Attachment"))
                         {
                             AddCSVRow(sb, drvMessage);
                         }
@@ -786,7 +784,7 @@ namespace CyviTia.AddinUtils
                 {
                     case PfTOptions.OutputType.HTML:
                         // The cover page is written twice: once to AppData as Word's import
-                        // source, and once into the temp working folder for HTML output.
+                        // source, and once into the output folder for HTML output.
                         WriteTextToFile(coverPageContent, Output.TempWorkingFolderPath + @"\CoverPage.html");
                         break;
                     case PfTOptions.OutputType.PDF:

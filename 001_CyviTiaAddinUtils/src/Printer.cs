@@ -17,11 +17,11 @@ namespace CyviTia.AddinUtils
         }
 
         /// <summary>
-        /// Remembers the default in use before, for ResetPrinterToPreviousWindowsDefault.
+        /// Remembers the default in use before the first change, for ResetPrinterToPreviousWindowsDefault.
         /// </summary>
         public static void SetWindowsDefaultPrinter(string name)
         {
-            previousDefaultPrinterName = CurrentWindowsDefaultPrinterName;
+            if (previousDefaultPrinterName == null) previousDefaultPrinterName = CurrentWindowsDefaultPrinterName;
             chosenDefaultPrinterName = name;
         }
 
@@ -31,6 +31,7 @@ namespace CyviTia.AddinUtils
         public static void ResetPrinterToPreviousWindowsDefault()
         {
             chosenDefaultPrinterName = previousDefaultPrinterName;
+            previousDefaultPrinterName = null;
         }
     }
 }

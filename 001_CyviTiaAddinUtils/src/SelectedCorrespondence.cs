@@ -121,6 +121,7 @@ namespace CyviTia.AddinUtils
                 if (dsCorrespondence.MinDateMessageInfo.Count > 0)
                 {
                     ShowInvalidDatesWarning(sb);
+                    ReportMinDateEvents();
                 }
             }
         }

@@ -118,7 +118,7 @@ Public Class TabJobTests
     <Fact>
     Public Sub UnreadableQuotedDateIsWarnedAboutAfterLoadingAndShownRedBesideGreyAttachments()
         Dim frm = OpenOnSeveral(True)
-        Assert.Equal({"Enter the date and time this message was sent", "Loading and intial processing complete.", "WARNING - INVALID DATES"}, loaded)
+        Assert.Equal({"Enter the date and time this message was sent", "Loading and intial processing complete.", "WARNING - INVALID DATES", "PfT could not parse date"}, loaded)
         Go(frm, frm.tabMessagesGrid)
         Dim rows = Enumerable.Range(0, frm.CorrespondenceBindingSource.Count)
         Dim attachment = rows.First(Function(i) Row(frm, i)._To.StartsWith("Attachment"))

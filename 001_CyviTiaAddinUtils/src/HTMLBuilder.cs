@@ -458,7 +458,7 @@ namespace CyviTia.AddinUtils
                 }
 
                 // Every header field is encoded before it goes into the markup, so angle brackets
-                // in names or subjects can't form tags.
+                // in names or subjects can't form tags; the attachment links come encoded.
                 strSender = WebUtility.HtmlEncode(strSender);
 
                 string sentOn = string.Format("{0} {1}", oMail.SentOn.ToLongDateString(), oMail.SentOn.ToShortTimeString());
@@ -473,7 +473,7 @@ namespace CyviTia.AddinUtils
 
                 StringBuilder hdrBuilder = new StringBuilder();
 
-                string attachmentString = WebUtility.HtmlEncode(Mail.AttachmentDisplayNames(oMail));
+                string attachmentString = Mail.AttachmentDisplayNames(oMail);
 
                 // HTML bodies get bold labels and a closing span. The plain branch writes neither.
                 if (oMail.BodyFormat == OlBodyFormat.olFormatHTML)

@@ -113,6 +113,7 @@ Public Class OutputTests
         Assert.Contains("<A name=""" & firstLink & """></A>", html)
         Assert.Matches("<H2 [^>]*> [^<]*Jane Smith", html)
         Assert.Contains("<B>From:</B> Jane Smith<BR/>", html)
+        Assert.Contains("<a href=""draft-contract.txt"">draft-contract.txt</a>", html)
         Assert.Contains("Please find attached the draft contract", html)
         Assert.Contains("<a href=""#MessageList"" > Back to message list</a>", html)
         ' Evaluation: only the first message.

@@ -10,6 +10,7 @@ using System.IO;
 using System.Linq;
 using System.Text;
 using System.Text.RegularExpressions;
+using HtmlAgilityPack;
 using PdfSharp;
 using PdfSharp.Drawing;
 using PdfSharp.Fonts;
@@ -87,7 +88,7 @@ namespace Microsoft.Office.Interop.Word
                 {
                     var container = new HtmlContainer { Location = new XPoint(Margin, Margin), MaxSize = new XSize(text.Width, 0) };
                     laidOut.Add((container, pdf.PageCount));
-                    container.SetHtml(Regex.Replace(Html(run, true), @"<a\s+name\s*=\s*[""']?([^""'\s>]+)[""']?",
+                    container.SetHtml(Regex.Replace(Tidy(Html(run, true)), @"<a\s+name\s*=\s*[""']?([^""'\s>]+)[""']?",
                         m => { names.Add(m.Groups[1].Value); return m.Value + " id='" + m.Groups[1].Value + "'"; }, RegexOptions.IgnoreCase), null);
                     container.PageSize = text;
                     container.MarginTop = container.MarginBottom = Margin;
@@ -157,6 +158,25 @@ namespace Microsoft.Office.Interop.Word
             if (!forPdf && Footer.Inlines.Count > 0) sb.Append("<div style='mso-element:footer' id=f1>" + Footer.Html() + "</div>");
             return sb.Append("</div></body></html>").ToString();
         }
+
+        /// <summary>
+        /// Mends the tag soup that Word takes but HtmlRenderer lays out out of order or drops: a span or
+        /// font left open around block content becomes a div, and html, head and body wrappers inside
+        /// the body give way to what they hold (but a title).
+        /// </summary>
+        static string Tidy(string html)
+        {
+            var doc = new HtmlDocument();
+            doc.LoadHtml(html);
+            foreach (var node in doc.DocumentNode.Descendants().ToList())
+                if (node.Name == "title" ? node.Ancestors("body").Any() : node.Name is "html" or "head" or "body" && node.Ancestors("body").Any())
+                    node.ParentNode.RemoveChild(node, node.Name != "title");
+                else if (node.Name is "span" or "font" && node.Descendants().Any(d => Blocks.Contains(d.Name)))
+                    node.Name = "div";
+            return doc.DocumentNode.OuterHtml;
+        }
+
+        static readonly string[] Blocks = { "p", "div", "center", "h1", "h2", "h3", "h4", "h5", "h6", "hr", "table", "ul", "ol", "li", "blockquote", "pre" };
 
         /// <summary>Gives PDFsharp the installed TrueType file that fontconfig finds closest to each face.</summary>
         class FontFiles : IFontResolver

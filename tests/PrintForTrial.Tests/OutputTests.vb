@@ -173,7 +173,7 @@ Public Class OutputTests
         folder = NewFolder("pdf")
         Output(frm.btnPDF, folder, DialogResult.Yes)
         Dim text = PdfText(IO.Path.Combine(folder, "Record of an email chain.pdf"))
-        For Each part In {"Record of an email chain", "***** Attachment: draft-contract.txt *****", "DRAFT SERVICES CONTRACT", "Back to message list", "Page 1 of 2", "Page 2 of 2"}
+        For Each part In {"Record of an email chain", "Message List", "***** Attachment: draft-contract.txt *****", "DRAFT SERVICES CONTRACT", "Back to message list", "Page 1 of 2", "Page 2 of 2"}
             Assert.Contains(part, text)
         Next
         Assert.DoesNotContain("Please find attached", text)

@@ -90,7 +90,7 @@ namespace Microsoft.Office.Interop.Word
                     laidOut.Add((container, pdf.PageCount));
                     container.SetHtml(Regex.Replace(Tidy(Html(run, true)), @"<a\s+name\s*=\s*[""']?([^""'\s>]+)[""']?",
                         m => { names.Add(m.Groups[1].Value); return m.Value + " id='" + m.Groups[1].Value + "'"; }, RegexOptions.IgnoreCase), null);
-                    container.PageSize = text;
+                    container.PageSize = new XSize(text.Width + Margin, text.Height);
                     container.MarginTop = container.MarginBottom = Margin;
                     using (var measure = XGraphics.CreateMeasureContext(text, XGraphicsUnit.Point, XPageDirection.Downwards))
                         container.PerformLayout(measure);

@@ -53,13 +53,15 @@ namespace CyviTia.AddinUtils.DataSets
             message.HtmlBeforeBody = HTMLMessageSplitter.HtmlEverythingNeededBeforeBody;
             message.HtmlAfterBody = HTMLMessageSplitter.HtmlEverythingNeededAfterBody;
             message["AttachmentCount"] = Mail.CountOfNonEmbeddedAttachments(mail);
+            // The folder Mail saves this email's attachments in.
+            string tempFolderName = Mail.SetMessageID(mail) + "_files";
             foreach (Attachment attachment in mail.Attachments)
             {
                 bool embedded = Mail.AttachmentIsEmbedded(attachment);
                 // Already saved by the caller; SaveAttachment gives back the path it is saved at.
                 string path = embedded ? null : Mail.SaveAttachment(attachment);
                 string fileName = embedded ? Utils.GetFilenameWithoutIllegalCharacters(attachment.FileName) : FileNameOf(path);
-                Attachments.Rows.Add(id, embedded, mail.SentOn.Ticks + "_files", fileName, mail.SenderName, mail.SentOn);
+                Attachments.Rows.Add(id, embedded, tempFolderName, fileName, mail.SenderName, mail.SentOn);
                 if (embedded) continue;
                 var row = Messages.AddRow(id, mail.SenderName, AttachmentMark, fileName, mail.SentOn);
                 row.PlainTextBody = path;

@@ -267,7 +267,7 @@ namespace CyviTia.AddinUtils
             else
             {
                 StartTag = MessageStarts[0];
-                EndTag = MessageStarts.Count-1;
+                EndTag = elements.Length-1;
                 AddMessageToSubMessages(StartTag, EndTag, ref elements, AddFormatting);
             }
         }

@@ -66,6 +66,17 @@ namespace CyviTia.AddinUtils.Tests
         }
 
         [Fact]
+        public void WithoutAppendedMessagesEachEmailIsOneWholeMessage()
+        {
+            PfTOptions.ProcessAppendedMessages = false;
+            var rows = Sorted(Load("04 RE Contract.eml"));
+
+            Assert.Equal("Carol White", rows.Single().From);
+            Assert.Contains("Looks good to me", rows[0].HTMLBody);
+            Assert.Contains("Agreed on both points", rows[0].HTMLBody);
+        }
+
+        [Fact]
         public void SeveralEmailsGiveEveryMessageOnceAndCountTheDuplicates()
         {
             var rows = Sorted(Load("01 Contract.eml", "02 RE Contract.eml", "03 RE Contract.eml", "04 RE Contract.eml"));

@@ -27,8 +27,13 @@ Namespace Global.AddIn
             Return frm
         End Function
 
+        ''' <summary>
+        ''' Shows the search assistant as the dialog it is: the command returns once it is done.
+        ''' </summary>
         Public Sub OnSearchAssistantClick()
-            Call New frmPfTFinder().Show()
+            Using frm As New frmPfTFinder()
+                frm.ShowDialog()
+            End Using
         End Sub
 
         Public Sub OnShutdown()

@@ -200,6 +200,23 @@ Public Class AddinTests
         Assert.True(frm.Visible)
     End Sub
 
+    <Fact>
+    Public Sub SearchAssistantCommandReturnsOnceTheAssistantIsDone()
+        Using timer As New Timer With {.Interval = 50}
+            AddHandler timer.Tick,
+                Sub()
+                    Dim finder = Application.OpenForms.OfType(Of frmPfTFinder)().FirstOrDefault(Function(f) f.Visible)
+                    If finder Is Nothing Then Return
+                    finder.Controls.Find("txtSearchElement1", True).Single().Text = "contract"
+                    CType(finder.Controls.Find("btnFind", True).Single(), Button).PerformClick()
+                End Sub
+            timer.Start()
+            addin.OnSearchAssistantClick()
+        End Using
+        Assert.Equal("contract", app.ActiveExplorer().LastSearch)
+        Assert.Empty(Application.OpenForms.OfType(Of frmPfTFinder)())
+    End Sub
+
 End Class
 
 ''' <summary>

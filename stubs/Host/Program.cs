@@ -1,6 +1,6 @@
 // Host example: plays Outlook's part and no more. It opens a mailbox folder with the Outlook stand-in, selects
-// mails (or opens one in an inspector), writes the registry values Windows and Office would hold, starts the
-// licence service stand-in, then starts the add-in and presses its ribbon command as Outlook would.
+// mails (or opens one in an inspector; the stand-in writes the registry values Windows and Office would hold),
+// starts the licence service stand-in, then starts the add-in and presses its ribbon command as Outlook would.
 // Usage: Host [--mailbox DIR] [--user ADDRESS] [--inspector FILE | FILE...] [--finder] [--close-after SECONDS]
 // FILE is a mail's file name in Inbox or Sent Items (e.g. "01 Contract.eml" or "Sent Items/02 RE Contract.eml");
 // with none, all of Inbox is selected.
@@ -10,7 +10,6 @@ using System.IO;
 using System.Linq;
 using System.Windows.Forms;
 using CyviTia.AddinUtils;
-using Microsoft.Win32;
 using Outlook = Microsoft.Office.Interop.Outlook;
 
 static class Program
@@ -49,19 +48,6 @@ static class Program
         else
             app.Select(files.Count > 0 ? files.Select(Find).ToArray()
                 : ns.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderInbox).Items.Cast<Outlook.MailItem>().ToArray());
-
-        // What Windows and Office hold under HKLM (Mono keeps HKLM in /etc/mono/registry: writable by root).
-        try
-        {
-            using (var key = Registry.LocalMachine.CreateSubKey(@"Hardware\Description\System\CentralProcessor\0"))
-                key.SetValue("Identifier", "Intel64 Family 6 Model 158 Stepping 10");
-            using (var key = Registry.LocalMachine.CreateSubKey(@"Software\Microsoft\Office\" + app.Version.Split('.')[0] + @".0\Outlook"))
-                key.SetValue("Bitness", "x64");
-        }
-        catch (UnauthorizedAccessException ex)
-        {
-            Console.Error.WriteLine("HKLM not written (" + ex.Message + "): Windows and Outlook bitness read as not known.");
-        }
 
         using (LicenceService.LicenceServiceStandIn.Start(port))
         {

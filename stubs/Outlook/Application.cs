@@ -3,6 +3,7 @@
 // disk; its subfolders are Outlook's folders and each .eml or .msg file in one is an item.
 // Members for the host program (not Outlook's):
 //   new Application(mailboxFolder)          opens the mailbox (creates Inbox, Sent Items, Drafts, Outbox, Deleted Items)
+//                                           and writes what Windows and Office hold under HKLM where Outlook runs
 //   SetCurrentUser(smtpAddress, name)       the user NameSpace.CurrentUser answers and Send() sends as
 //   Select(params MailItem[] items)         the explorer's selection; the explorer becomes the active window
 //   Open(MailItem item)                     shows the item in an inspector, which becomes the active window
@@ -12,6 +13,7 @@ using System.Collections;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
+using Microsoft.Win32;
 
 namespace Microsoft.Office.Interop.Outlook
 {
@@ -31,6 +33,23 @@ namespace Microsoft.Office.Interop.Outlook
                 Directory.CreateDirectory(Path.Combine(Root, name));
             explorer.CurrentFolder = Folder("Inbox");
             activeWindow = explorer;
+            WriteMachineRegistry();
+        }
+
+        // Mono keeps HKLM in the folder MONO_REGISTRY_PATH names, else in /etc/mono/registry (writable by root).
+        void WriteMachineRegistry()
+        {
+            try
+            {
+                using (var key = Registry.LocalMachine.CreateSubKey(@"Hardware\Description\System\CentralProcessor\0"))
+                    key.SetValue("Identifier", "Intel64 Family 6 Model 158 Stepping 10");
+                using (var key = Registry.LocalMachine.CreateSubKey(@"Software\Microsoft\Office\" + Version.Split('.')[0] + @".0\Outlook"))
+                    key.SetValue("Bitness", "x64");
+            }
+            catch (UnauthorizedAccessException ex)
+            {
+                Console.Error.WriteLine("HKLM not written (" + ex.Message + "): Windows and Outlook bitness read as not known.");
+            }
         }
 
         public string Version => "16.0.0.0";

@@ -12,10 +12,9 @@ Public Class AddinTests
     Private ReadOnly forms As New List(Of Form)
 
     Public Sub New()
-        RegManager.Write(RegManager.RegKeyEvalsUsed, Nothing)
-        RegManager.Write("LicenceServiceUrl", Nothing)
         app.Select(inbox(0))
         addin.OnStartup(app)
+        SampleOutlook.ResetSavedOptions()
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -261,5 +260,16 @@ Friend Module SampleOutlook
         app.SetCurrentUser("user@example.com")
         Return app
     End Function
+
+    ''' <summary>
+    ''' Once the add-in has started: the add-in's saved options are only those a closed form of an
+    ''' earlier session leaves for loading (quoted messages split, duplicates dropped), so that nothing
+    ''' one test saves reaches another. A test that depends on another saved value sets it.
+    ''' </summary>
+    Sub ResetSavedOptions()
+        Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree("Software\" & Info.CompanyName & "\" & Info.ProductName, False)
+        RegManager.Write(PfTOptions.RegKeyProcessAppendedMessages, "True")
+        RegManager.Write(PfTOptions.RegKeyCheckForDuplicatesBeforeAddingMessage, "True")
+    End Sub
 
 End Module

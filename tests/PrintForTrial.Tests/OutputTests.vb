@@ -22,7 +22,7 @@ Public Class OutputTests
                     From m In ns.GetDefaultFolder(f).Items.Cast(Of Outlook.MailItem)()
                     Where Not m.EntryID.EndsWith("05 RE Contract.eml") Select m).ToArray())
         addin.OnStartup(app)
-        RegManager.Write(RegManager.RegKeyEvalsUsed, Nothing)
+        SampleOutlook.ResetSavedOptions()
         Environment.SetEnvironmentVariable("EXPLORER_LOG", explorerLog)
         Dim stubsBin = IO.Path.Combine(Root, "stubs", "bin")
         If Not Environment.GetEnvironmentVariable("PATH").Contains(stubsBin) Then Environment.SetEnvironmentVariable("PATH", stubsBin & ":" & Environment.GetEnvironmentVariable("PATH"))

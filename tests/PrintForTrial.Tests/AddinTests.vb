@@ -64,7 +64,6 @@ Public Class AddinTests
     <Fact>
     Public Sub RibbonCommandLoadsTheSelectedEmails()
         app.Select(inbox)
-        RegManager.Write(PfTOptions.RegKeyProcessAppendedMessages, "True")
         Using closer As New DialogCloser()
             Dim frm = OpenForm()
             Assert.Equal("Number of emails selected:", frm.lblSummary1.Text)

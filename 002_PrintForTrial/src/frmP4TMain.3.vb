@@ -194,7 +194,8 @@ Partial Public Class frmP4TMain
                         strName = strName.Substring(0, strName.IndexOf(" (sender of current email)"))
                     End If
 
-                    SelectedCorrespondence.dsCorrespondence.SetSelectedValueOfMessagesFrom(strName, chk.Checked)
+                    ' An indeterminate box (some of the sender's messages selected) leaves them as they are.
+                    If chk.CheckState <> CheckState.Indeterminate Then SelectedCorrespondence.dsCorrespondence.SetSelectedValueOfMessagesFrom(strName, chk.Checked)
                 End If
             Next
         End If

@@ -149,6 +149,19 @@ Public Class AddinTests
     End Sub
 
     <Fact>
+    Public Sub APartlySelectedSenderKeepsTheirSelectionWhenTheSendersTabIsLeft()
+        app.Open(inbox(2))
+        Dim frm = OpenForm()
+        Dim partly = Messages().GroupBy(Function(m) m.From).First(Function(g) g.Count() > 1).ToList()
+        partly(0).Selected = False
+        frm.TabControl1.SelectedTab = frm.tabSenders
+        Assert.Equal(CheckState.Indeterminate, frm.sendersFlowLayoutPanel.Controls.OfType(Of CheckBox)().Single(Function(b) b.Name = partly(0).From).CheckState)
+        frm.TabControl1.SelectedTab = frm.tabLoad
+        Assert.False(partly(0).Selected)
+        Assert.True(partly(1).Selected)
+    End Sub
+
+    <Fact>
     Public Sub MessageTabsShowEachMessageAndTheirTicksSelect()
         app.Open(inbox(2))
         Dim frm = OpenForm()

@@ -100,7 +100,7 @@ Partial Public Class frmP4TMain
         ElseIf optMultipleDocuments.Checked Then
             Return PfTOptions.FileOrganisation.EachSelectedMessageInSeparateFile
         Else
-            Return String.Empty
+            Return PfTOptions.SelectedFileOrganisation
         End If
 
     End Function

@@ -318,6 +318,8 @@ Partial Public Class frmP4TMain
             filename = objMI.Subject & " from:" & objMI.SenderName & " on " & objMI.SentOn.ToLongDateString
 
             filename = InputBox(filename, "Edit file name", filename)
+            ' Cancel returns an empty name: nothing is saved.
+            If filename = String.Empty Then Exit Sub
             filename = GetFilenameWithoutIllegalCharacters(filename)
             ' For example, a TestDataPath of C:\Test and the name "Hello" give C:\Test\Hello.msg
             ' and C:\Test\Hello.html.

@@ -161,12 +161,11 @@ Partial Public Class frmP4TMain
                 Case tabOutput.Name
 
                     If Not ThereIsContentSelected() Then
-                        ' Setting SelectedTab here raises this handler again, for the Layout tab,
-                        ' before the line below runs.
+                        ' Setting SelectedTab here raises this handler again, for the Layout tab.
                         TabControl1.SelectedTab = tabLayout
+                    Else
+                        UserClicksOutputTab()
                     End If
-
-                    UserClicksOutputTab()
 
                 Case Else
 
@@ -386,7 +385,11 @@ Partial Public Class frmP4TMain
             ' Every message gets a tab, not only the selected ones, so any of them can be ticked.
             SelectedCorrespondence.dsCorrespondence.SelectedMessagesOnly = False
 
+            Dim oldPages As TabPage() = messagesTabControl.TabPages.Cast(Of TabPage)().ToArray()
             messagesTabControl.TabPages.Clear()
+            For Each oldPage As TabPage In oldPages
+                oldPage.Dispose()
+            Next
             For Each drv As DataRowView In SelectedCorrespondence.dsCorrespondence.SortedMessagesDataView
                 ' Attachment rows get no tab.
                 If Not drv("To").ToString.StartsWith("Attachment") Then

@@ -411,6 +411,8 @@ Partial Public Class frmP4TMain
                         ' Assigning a new instance to this WithEvents field attaches the
                         ' DocumentCompleted handler. Printing, counting and closing all happen
                         ' there once the HTML has loaded, so nothing is printed in this method.
+                        ' The previous print's browser is disposed first.
+                        WebBrowserForPrinting.Dispose()
                         WebBrowserForPrinting = New WebBrowser()
                         Dim strHtml As String = HTMLBuilder.HTMLCustomisedDoc()
                         WebBrowserForPrinting.DocumentText = strHtml

@@ -32,16 +32,16 @@ namespace CyviTia.AddinUtils
                 clean = clean.Replace(emptyEnv, "");
             }
 
-            // The match has no semicolon, so "&#160;" becomes "nbsp;".
-            clean = clean.Replace("&#160", "nbsp");
+            // The numeric non-breaking space becomes the named entity.
+            clean = clean.Replace("&#160;", "&nbsp;");
 
             if (PfTOptions.RemoveDivs)
             {
                 clean = RemoveDivs(clean);
             }
 
-            // This runs last because stripping "/div" leaves "</>"-style remnants and "<>" pairs
-            // for this step to remove.
+            // This runs last because cutting each "</div>" down to "<>" leaves pairs for this
+            // step to remove.
             clean = RemoveEmptyAngleBrackets(clean);
 
             return clean;
@@ -77,14 +77,16 @@ namespace CyviTia.AddinUtils
             {
                 int startIndex = lowerHtml.IndexOf("<div");
                 int endIndex = lowerHtml.IndexOf(">", startIndex);
+                // An opening tag left unclosed runs to the end of the text.
+                if (endIndex < 0) endIndex = html.Length - 1;
 
                 string temp = html.Substring(startIndex, endIndex - startIndex + 1);
 
                 // Replace removes every identical copy of this opening tag at once. All closing
-                // "/DIV" and "/div" text goes in the same pass.
+                // "</DIV" and "</div" tags go in the same pass.
                 html = html.Replace(temp, "");
-                html = html.Replace("/DIV", "");
-                html = html.Replace("/div", "");
+                html = html.Replace("</DIV", "<");
+                html = html.Replace("</div", "<");
             }
 
             return html;

@@ -269,8 +269,8 @@ namespace CyviTia.AddinUtils
 
             if (PfTOptions.ShowPageHeaderForEachPage)
             {
-                // The id holds the encoded header text and the A element holds the name. Both sit
-                // on the heading so either can serve as a link target.
+                // The id holds the header text made an identifier and the A element holds the
+                // name. Both sit on the heading so either can serve as a link target.
                 sbCurrentDoc.Append(@"<H2 " + strBookMark + @" " + strPageHeaderStyle + styleForPageHeading + @"> " + WebUtility.HtmlEncode(strSubjectForThisPageHeader));
 
                 sbCurrentDoc.Append(" <A " + strBookMarkName + @"></A>");
@@ -365,17 +365,17 @@ namespace CyviTia.AddinUtils
             }
             else if (PfTOptions.SelectedHeaderFormat == PfTOptions.FileNameOption.SortableDateSenderName)
             {
-                // The parts are not zero padded. For example, month 7, day 3 and time 9:05 come
-                // out as "7-3  9:5" after the year, so text order and date order can differ.
+                // The parts are zero padded. For example, month 7, day 3 and time 9:05 come
+                // out as "07-03  09:05" after the year, so text order and date order agree.
                 sb.Append(dtSentOn.Year.ToString());
                 sb.Append(@"-");
-                sb.Append(dtSentOn.Month.ToString());
+                sb.Append(dtSentOn.Month.ToString("00"));
                 sb.Append(@"-");
-                sb.Append(dtSentOn.Day.ToString());
+                sb.Append(dtSentOn.Day.ToString("00"));
                 sb.Append("  ");
-                sb.Append(dtSentOn.Hour.ToString());
+                sb.Append(dtSentOn.Hour.ToString("00"));
                 sb.Append(@":");
-                sb.Append(dtSentOn.Minute.ToString());
+                sb.Append(dtSentOn.Minute.ToString("00"));
             }
 
             return sb.ToString();
@@ -448,7 +448,7 @@ namespace CyviTia.AddinUtils
 
                 // If the message was sent on someone's behalf, that person is shown as the sender
                 // instead of the account that sent it.
-                if (oMail.SenderName != oMail.SentOnBehalfOfName)
+                if (!string.IsNullOrEmpty(oMail.SentOnBehalfOfName) && oMail.SenderName != oMail.SentOnBehalfOfName)
                 {
                     strSender = oMail.SentOnBehalfOfName;
                 }
@@ -475,7 +475,7 @@ namespace CyviTia.AddinUtils
 
                 string attachmentString = Mail.AttachmentDisplayNames(oMail);
 
-                // HTML bodies get bold labels and a closing span. The plain branch writes neither.
+                // HTML bodies get bold labels. The plain branch writes none. Both close their span.
                 if (oMail.BodyFormat == OlBodyFormat.olFormatHTML)
                 {
                     hdrBuilder.AppendLine(strTahmoStyleFontSize10SpanStart);
@@ -531,6 +531,8 @@ namespace CyviTia.AddinUtils
                     {
                         hdrBuilder.AppendLine(@"Categories:     " + WebUtility.HtmlEncode(oMail.Categories) + "<BR/>");
                     }
+
+                    hdrBuilder.AppendLine(strSpanEnd);
                 }
                 return hdrBuilder.ToString();
             }
@@ -822,7 +824,7 @@ namespace CyviTia.AddinUtils
             string cssName = ValidatedCssIdentifier(name);
 
             // Put quotes around it
-            cssName = "id=" + Microsoft.VisualBasic.Strings.Chr(34) + WebUtility.HtmlEncode(name) + Microsoft.VisualBasic.Strings.Chr(34);
+            cssName = "id=" + Microsoft.VisualBasic.Strings.Chr(34) + WebUtility.HtmlEncode(cssName) + Microsoft.VisualBasic.Strings.Chr(34);
 
             return cssName;
         }

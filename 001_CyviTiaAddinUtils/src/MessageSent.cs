@@ -204,21 +204,24 @@ namespace CyviTia.AddinUtils
         /// </summary>
         private static DateTime AskUserToEnterDate(DateTime sentOn, string lines)
         {
-            frmDateTimeEdit frm = new frmDateTimeEdit();
-            frm.datePicker.MinDate = DateTime.MinValue;
-            frm.timePicker.MinDate = DateTime.MinValue;
-            frm.datePicker.Value = frm.datePicker.MinDate;
-            frm.timePicker.Value = frm.timePicker.MinDate;
-            frm.txtMessageHeading.Text = lines;
-            frm.ShowDialog();
-            if (frm.DialogResult == DialogResult.OK)
+            using (frmDateTimeEdit frm = new frmDateTimeEdit())
             {
-                DateTime dt = frm.datePicker.Value.Date + frm.timePicker.Value.TimeOfDay;
-                return dt;
-            }
-            else
-            {
-                return sentOn;
+                // DateTimePicker.MinimumDateTime is the lowest minimum a picker accepts.
+                frm.datePicker.MinDate = DateTimePicker.MinimumDateTime;
+                frm.timePicker.MinDate = DateTimePicker.MinimumDateTime;
+                frm.datePicker.Value = frm.datePicker.MinDate;
+                frm.timePicker.Value = frm.timePicker.MinDate;
+                frm.txtMessageHeading.Text = lines;
+                frm.ShowDialog();
+                if (frm.DialogResult == DialogResult.OK)
+                {
+                    DateTime dt = frm.datePicker.Value.Date + frm.timePicker.Value.TimeOfDay;
+                    return dt;
+                }
+                else
+                {
+                    return sentOn;
+                }
             }
         }
         /// <summary>

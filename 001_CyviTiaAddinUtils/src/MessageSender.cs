@@ -41,7 +41,7 @@ namespace CyviTia.AddinUtils
             }
             catch (Exception ex)
             {
-                Log.Error(ex, "lines: " + lines.ToString(), "", false);
+                Log.Error(ex, "lines: " + string.Join(Environment.NewLine, lines), "", false);
             }
             return sender;
         }

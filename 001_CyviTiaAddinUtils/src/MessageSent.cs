@@ -43,7 +43,7 @@ namespace CyviTia.AddinUtils
             }
             catch (Exception ex)
             {
-                Log.Error(ex, "lines: " + lines, "", false);
+                Log.Error(ex, "lines: " + lnes, "", false);
             }
             // Any exception above leaves sentOn at MinValue, so a parse failure also leads here.
             if (sentOn == DateTime.MinValue)

@@ -42,7 +42,7 @@ namespace CyviTia.AddinUtils
             }
             catch (Exception ex)
             {
-                Log.Error(ex, "lines: " + lines.ToString(), "", false);
+                Log.Error(ex, "lines: " + string.Join(Environment.NewLine, lines), "", false);
             }
             if (string.IsNullOrEmpty(subject))
             {

@@ -19,10 +19,10 @@ namespace CyviTia.AddinUtils
                     {
                         if ((MessageUtils.LineIsSubjectLine(lines[index])))
                         {
-                            // The offset 8 is the length of "Subject:"; a match on "Betreff" or
-                            // "Objet:" alone gives an IndexOf of -1, so the text from character 7
-                            // is taken.
-                            subject = lines[index].Substring(lines[index].IndexOf("Subject:") + 8).Trim();
+                            // The text after the first colon from the label that matched, so
+                            // "Betreff: x" and "Objet: x" give "x" as "Subject: x" does.
+                            string label = MessageUtils.openingsForSubjectLine.First(item => lines[index].Contains(item));
+                            subject = lines[index].Substring(lines[index].IndexOf(':', lines[index].IndexOf(label)) + 1).Trim();
                         }
                     }
                 }
@@ -31,9 +31,9 @@ namespace CyviTia.AddinUtils
                     // Some emails have the subject line without "Subject:", so look for "re:" in the lines.
                     for (int index = 0; index < lines.Length; index++)
                     {
-                        // Matches anywhere on the line, in any case, and the last matching line
-                        // wins.
-                        if (lines[index].ToLower().Contains("re:"))
+                        // Matches "re:" as a word anywhere on the line, in any case, and the last
+                        // matching line wins.
+                        if (System.Text.RegularExpressions.Regex.IsMatch(lines[index], @"\bre:", System.Text.RegularExpressions.RegexOptions.IgnoreCase))
                         {
                             subject = lines[index].Trim();
                         }

@@ -26,6 +26,13 @@ namespace CyviTia.AddinUtils.Tests
             Assert.Equal(sentTo, message.SentTo);
         }
 
+        [Fact]
+        public void QuotedGermanHeaderGivesSubject()
+        {
+            var message = new clsSubMessage("<p><b>Von:</b> Hans Müller<br><b>Gesendet:</b> Montag, 3. März 2014 10:15<br><b>An:</b> Fred Bloggs<br><b>Betreff:</b> Termine<br>Bis dann.</p>");
+            Assert.Equal("Termine", message.Subject);
+        }
+
         [Theory]
         [InlineData("Sent: Monday To: Fred", "To: ", "ToStart", "To: Fred")]
         [InlineData("Fred Cc: Ann", "Cc: ", "OfTextFrom", "Fred ")]

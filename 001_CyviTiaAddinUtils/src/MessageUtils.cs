@@ -202,15 +202,14 @@ namespace CyviTia.AddinUtils
         {
             line = SentToNameLineExtractedFromLineWithoutLineBreaks(line);
             // Allow for To:Name rather than To: Name. Then index + 1 works.
-            if (line.StartsWith("To:"))
+            if (line.StartsWith("To:") || line.StartsWith("An:"))
             {
                 return line.Substring(line.IndexOf(":") + 1);
             }
             else if (line.StartsWith("À"))// Need to remove À: because the colon has an accent on it.
             {
-                // Skips "À:" when the line starts with "À"; with "À :" the colon is left in the
-                // name.
-                return line.Substring(3);
+                // Skips "À:" or "À :" up to and including the colon.
+                return line.Substring(line.IndexOf(":") + 1);
             }
             else return line.Trim();
         }
@@ -309,9 +308,9 @@ namespace CyviTia.AddinUtils
             {
                 line = line.Substring(0, line.IndexOf("escribió:"));
             }
-            else if (line.EndsWith("a écrit:"))
+            else if (line.EndsWith("a écrit:") || line.EndsWith("a écrit :"))
             {
-                line = line.Substring(0, line.IndexOf("a écrit:"));
+                line = line.Substring(0, line.IndexOf("a écrit"));
             }
             return line.Trim();
         }

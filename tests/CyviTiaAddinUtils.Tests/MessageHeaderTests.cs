@@ -18,6 +18,10 @@ namespace CyviTia.AddinUtils.Tests
             "John Smith", "Fred Bloggs")]
         [InlineData("<p>On Mon, 3 Mar 2014 at 10:15, John Smith &lt;john@example.com&gt; wrote:</p><p>See you then.</p>",
             "John Smith", "")]
+        [InlineData("<p><b>Von:</b> Hans Müller<br><b>Gesendet:</b> Montag, 3. März 2014 10:15<br><b>An:</b> Fred Bloggs<br><b>Betreff:</b> Termine<br>Bis dann.</p>",
+            "Hans Müller", "Fred Bloggs")]
+        [InlineData("<p>Le 03/03/2014 10:15, Jean Dupont a écrit :<br>À bientôt.</p>",
+            "Jean Dupont", "")]
         public void QuotedHeaderGivesSenderDateAndRecipients(string html, string sender, string sentTo)
         {
             var message = new clsSubMessage(html);

@@ -44,9 +44,8 @@ namespace CyviTia.AddinUtils
             monthNames.Add("Feb", "February");
 
             monthNames.Add("March", "March");
-            // These keys map to "Mar", not "March", so Translate returns the short form for them.
-            monthNames.Add("Mar.", "Mar");
-            monthNames.Add("Mar", "Mar");
+            monthNames.Add("Mar.", "March");
+            monthNames.Add("Mar", "March");
 
             monthNames.Add("April", "April");
             monthNames.Add("Apr.", "April");

@@ -33,11 +33,9 @@ namespace CyviTia.AddinUtils
             openingsForFromLine.Add("De&nbsp;:");
 
             openingForOnDateSenderWroteLine = new List<string>();
-            // "On" and "Le" have no trailing space, so any line starting with those letters can
-            // match when it also contains a "wrote" ending.
-            openingForOnDateSenderWroteLine.Add("On");
+            openingForOnDateSenderWroteLine.Add("On ");
             openingForOnDateSenderWroteLine.Add("El ");
-            openingForOnDateSenderWroteLine.Add("Le");
+            openingForOnDateSenderWroteLine.Add("Le ");
 
             endingForOnDateSenderWroteLine = new List<string>();
             endingForOnDateSenderWroteLine.Add("wrote:");
@@ -171,8 +169,8 @@ namespace CyviTia.AddinUtils
         #region HTML Specific
         internal static bool HtmlLineContainsItemInList(string line, List<string> list)
         {
-            line = line.Replace("&nbsp", " ");
-            return LineContainsItemInList(line, list);
+            return LineContainsItemInList(line, list)
+                || LineContainsItemInList(line.Replace("&nbsp;", " "), list);
         }
         #endregion
         #region Sent From Line Specific
@@ -324,6 +322,7 @@ namespace CyviTia.AddinUtils
             correspondents = correspondents.Replace("&lt;", "<");   // Replaces < because Outlook
             correspondents = correspondents.Replace("&gt;", ">");   // property data for OST file is encoded.
             correspondents = correspondents.Replace("\"", "");      // Mindless stupid quotation mark thing.
+            correspondents = correspondents.Replace("&quot;", "");
             // The ampersand is removed rather than decoded.
             correspondents = correspondents.Replace("&amp;", "");   // Ampersand keyboard code
             correspondents = correspondents.Replace("quot;", "");

@@ -206,7 +206,7 @@ namespace CyviTia.AddinUtils
                 }
 
                 
-                if (i>1)
+                if (i>0)
                 {
                     if (elements[i-1].ToLower().Contains("<body")) blnShowBodyWithoutEnclosingTags = true;
                 }

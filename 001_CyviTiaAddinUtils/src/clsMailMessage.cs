@@ -259,9 +259,8 @@ namespace CyviTia.AddinUtils
                     htmlBodyOpeningTag = elements[i] + ">";
                 }
                 // The body content starts on the element after the "<body" tag, so the tag itself
-                // never lands in htmlBodyWithoutEnclosingTags. The check needs i > 1, so a "<body"
-                // tag at element 0 never turns body collection on.
-                if (i > 1)
+                // never lands in htmlBodyWithoutEnclosingTags.
+                if (i > 0)
                 {
                     if (elements[i - 1].ToLower().Contains("<body")) bodyIsNextElement = true;
                 }

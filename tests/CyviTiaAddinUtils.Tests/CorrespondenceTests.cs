@@ -34,6 +34,15 @@ namespace CyviTia.AddinUtils.Tests
             return SelectedCorrespondence.dsCorrespondence;
         }
 
+        // An email from Carol into the sample mailbox's Inbox, with the given HTML as its body.
+        internal static string Eml(SampleOutlook outlook, string html)
+        {
+            File.WriteAllText(Path.Combine(outlook.Mailbox, "Inbox", "06 RE Contract.eml"),
+                "From: \"Carol White\" <carol@example.com>\r\nTo: \"Bob Jones\" <bob@example.com>\r\nSubject: RE: Contract\r\n" +
+                "Date: Thu, 14 Mar 2024 09:30:00 +0000\r\nMIME-Version: 1.0\r\nContent-Type: text/html; charset=utf-8\r\n\r\n" + html + "\r\n");
+            return "06 RE Contract.eml";
+        }
+
         static List<Row> Sorted(DataSets.Correspondence ds) =>
             ds.SortedMessagesDataView().Cast<DataRowView>().Select(r => (Row)r.Row).ToList();
 
@@ -74,6 +83,14 @@ namespace CyviTia.AddinUtils.Tests
             Assert.Equal("Carol White", rows.Single().From);
             Assert.Contains("Looks good to me", rows[0].HTMLBody);
             Assert.Contains("Agreed on both points", rows[0].HTMLBody);
+        }
+
+        [Fact]
+        public void AnEmailWhoseHtmlStartsWithItsBodyTagKeepsItsText()
+        {
+            var rows = Sorted(Load(Eml(outlook, "<body><p>Signed copy attached.</p></body>")));
+
+            Assert.Contains("Signed copy attached.", rows.Single().HTMLBody);
         }
 
         [Fact]

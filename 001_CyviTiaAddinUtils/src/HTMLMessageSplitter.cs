@@ -356,7 +356,7 @@ namespace CyviTia.AddinUtils
                 int intRefOnMinimum = 0;
                 if (e < 21)
                 {
-                    intRefOnMinimum = e;
+                    intRefOnMinimum = 0;
                 }
                 else
                 {
@@ -375,6 +375,7 @@ namespace CyviTia.AddinUtils
                         {
                             ErrorHandler.Handle(ex, "", "e=" + e);
                         }
+                        break;
                     }
                 }
 

@@ -495,18 +495,17 @@ namespace CyviTia.AddinUtils
             {
                 int intStart = 0;
 
-                // This looks back at most 20 elements for "On ", and never below element 0. When e
-                // < 21, intStart equals e and the loop below runs zero times.
+                // This looks back at most 20 elements for "On ", and never below element 0.
                 if (e < 21)
                 {
-                    intStart = e;
+                    intStart = 0;
                 }
                 else
                 {
                     intStart = e - 20; //expanded search to find On start in a more variable position: "Letters timestamp" issues
                 }
-                // Every matching "On " element in the window adds its own start, so several starts
-                // can come from one "wrote:" line.
+                // Only the nearest "On " element above the "wrote:" line adds a start; an earlier
+                // one is message text or belongs to an earlier "wrote:" line.
                 for (int i = e - 1; i >= intStart; i += -1)
                 {
                     if (Elements[i].Contains("On "))
@@ -519,6 +518,7 @@ namespace CyviTia.AddinUtils
                         {
                             ErrorHandler.Handle(ex, "", "e=" + e.ToString());
                         }
+                        break;
                     }
                 }
                 if (!blnMessageStartFound)

@@ -43,6 +43,14 @@ namespace CyviTia.AddinUtils.Tests
             return "06 RE Contract.eml";
         }
 
+        // Carol's reply has a line starting "On " a few lines above the quoted "On ... wrote:" line.
+        internal const string ReplyWithAnOnLine = "<html><body>" +
+            "<p class=\"MsoNormal\"><span>Jane, Bob,</span></p><p class=\"MsoNormal\"><span>Fine by me.</span></p>" +
+            "<p class=\"MsoNormal\"><span>The payment term is agreed.</span></p><p class=\"MsoNormal\"><span>On reflection, the notice period can stay.</span></p>" +
+            "<p class=\"MsoNormal\"><span>Carol</span></p>" +
+            "<p class=\"MsoNormal\"><span>On Tue, 12 Mar 2024 at 10:15, <a href=\"mailto:jane@example.com\">Jane Smith</a> wrote:</span></p>" +
+            "<p class=\"MsoNormal\"><span>Agreed on both points.</span></p></body></html>";
+
         static List<Row> Sorted(DataSets.Correspondence ds) =>
             ds.SortedMessagesDataView().Cast<DataRowView>().Select(r => (Row)r.Row).ToList();
 
@@ -91,6 +99,16 @@ namespace CyviTia.AddinUtils.Tests
             var rows = Sorted(Load(Eml(outlook, "<body><p>Signed copy attached.</p></body>")));
 
             Assert.Contains("Signed copy attached.", rows.Single().HTMLBody);
+        }
+
+        [Fact]
+        public void ALineStartingWithOnAboveAWroteLineStaysInItsMessage()
+        {
+            var rows = Sorted(Load(Eml(outlook, ReplyWithAnOnLine)));
+
+            Assert.Equal(new[] { "Jane Smith", "Carol White" }, rows.Select(r => r.From));
+            Assert.Contains("On reflection", rows[1].HTMLBody);
+            Assert.DoesNotContain("On reflection", rows[0].HTMLBody);
         }
 
         [Fact]

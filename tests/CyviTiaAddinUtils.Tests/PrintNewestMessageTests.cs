@@ -26,6 +26,18 @@ namespace CyviTia.AddinUtils.Tests
         }
 
         [Fact]
+        public void ALineStartingWithOnAboveAWroteLineStaysInTheNewestMessage()
+        {
+            var mail = outlook.Mail(CorrespondenceTests.Eml(outlook, CorrespondenceTests.ReplyWithAnOnLine));
+            var message = new clsMailMessage(mail, true, "", false, clsMailMessage.Mode.PrintJust1);
+
+            Assert.Equal(2, message.subMessages.Count);
+            Assert.Contains("On reflection", message.subMessages[0].BodyHTML);
+            Assert.DoesNotContain("On reflection", message.subMessages[1].BodyHTML);
+            Assert.Contains("Agreed on both points", message.subMessages[1].BodyHTML);
+        }
+
+        [Fact]
         public void MailInAReadOnlyFolderPrintsThroughACopyInDeletedItems()
         {
             var original = File.ReadAllBytes(outlook.Mail("03 RE Contract.eml").EntryID);

@@ -145,7 +145,7 @@ namespace CyviTia.AddinUtils
 
             htmlBodyClosingTag = string.Empty;
             htmlHTMLClosingTag = string.Empty;
-            if (subMessagesHTML != null) subMessagesHTML.Clear();
+            subMessagesHTML = new List<string>();
         }
 
 
@@ -652,7 +652,7 @@ namespace CyviTia.AddinUtils
                 var fileNameWithQuotes = StringExtensions.TextWithinFirstSetOfBrackets(element);
                 if (fileNameWithQuotes.Contains("_files/"))
                 {
-                    fileNameWithQuotes = fileNameWithQuotes.Substring(fileNameWithQuotes.IndexOf("_files") );
+                    fileName = fileNameWithQuotes.Substring(fileNameWithQuotes.IndexOf("_files/") + 7);
                 }
                 return fileName;
             }
@@ -689,8 +689,9 @@ namespace CyviTia.AddinUtils
                 if (DownloadRemoteImageFile(fileName, savePath))
                 {
                     Log.Record("Image downloaded at " + savePath);
+                    return savePath;
                 }
-                return savePath;
+                return string.Empty;
             }
             catch (Exception ex)
             {
@@ -816,14 +817,19 @@ namespace CyviTia.AddinUtils
                             outputStream.Write(buffer, 0, bytesRead);
                         } while (bytesRead != 0);
                     }
+                    return true;
                 }
-                return true;
+                return false;
             }
             catch (Exception ex)
             {
                 Log.Error(ex, "", "url: " + uri + Environment.NewLine +
                                                        "fileName: " + fileName);
                 return false;
+            }
+            finally
+            {
+                if (response != null) response.Close();
             }
         }
 

@@ -905,11 +905,12 @@ namespace CyviTia.AddinUtils
         private MailItem CreateAndMoveDummyMail()
         {
             NameSpace oNs = null;
+            MAPIFolder where = null;
             try
             {
                 //The next line creates a dummy message which also assists with the save error (message could not be saved because another message is currently being saved, try again later.
                 oNs = Info.OutlookApplication.GetNamespace("MAPI");
-               MAPIFolder where = oNs.GetDefaultFolder(OlDefaultFolders.olFolderDeletedItems);
+               where = oNs.GetDefaultFolder(OlDefaultFolders.olFolderDeletedItems);
                try
                {
                    // Copy can fail for items in offline, non-readable stores. The fallback builds
@@ -929,7 +930,9 @@ namespace CyviTia.AddinUtils
                }
                 // If Move fails, the catch only logs it, and the dummy (possibly unmoved or null)
                 // is still returned.
+                MailItem copy = olDummyMessage;
                 olDummyMessage = (MailItem)olDummyMessage.Move(where);
+                if (copy != olDummyMessage) if (System.Runtime.InteropServices.Marshal.IsComObject(copy)) System.Runtime.InteropServices.Marshal.ReleaseComObject(copy);
              }
             catch (Exception ex)
             {
@@ -939,6 +942,7 @@ namespace CyviTia.AddinUtils
             {
                 if (!(oNs == null)) if (System.Runtime.InteropServices.Marshal.IsComObject(oNs)) System.Runtime.InteropServices.Marshal.ReleaseComObject(oNs);
                 oNs = null;
+                if (!(where == null)) if (System.Runtime.InteropServices.Marshal.IsComObject(where)) System.Runtime.InteropServices.Marshal.ReleaseComObject(where);
             }
             return olDummyMessage;
 
@@ -946,16 +950,15 @@ namespace CyviTia.AddinUtils
 
         private void RestoreFullMessageIfNecessary()
         {
-            // The saved backup bodies are written back only in PrintJust1 mode on a writable
-            // folder, which is the only case where the original was altered. Plain Body is set
-            // before HTMLBody, so HTMLBody decides the final body.
+            // The saved backup body is written back only in PrintJust1 mode on a writable
+            // folder, which is the only case where the original was altered. Only the body of the
+            // mail's own format is set, so a plain-text mail stays plain text.
             if (activeMode == Mode.PrintJust1 && !treatFolderAsReadOnly)
             {
                 Log.NewMethod("RestoreFullMessageIfNecessary");
                 try
                 {
-                    olMail.Body = plainTextBodyBackup;
-                    olMail.HTMLBody = HtmlBodyBackup;
+                    if (olMail.BodyFormat == OlBodyFormat.olFormatPlain) olMail.Body = plainTextBodyBackup; else olMail.HTMLBody = HtmlBodyBackup;
                     olMail.Save();
                 }
                 catch (Exception ex)

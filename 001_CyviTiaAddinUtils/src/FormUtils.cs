@@ -98,9 +98,8 @@ namespace CyviTia.AddinUtils
             // Get the real bounds for the tab rectangle.
             Rectangle _tabBounds = tabCtrl.GetTabRect(e.Index);
 
-            // Only an exact Selected state counts, so a selected tab that also carries another
-            // flag such as Focus is drawn as unselected.
-            if (e.State == DrawItemState.Selected)
+            // The Selected flag counts whatever other flags, such as Focus, come with it.
+            if ((e.State & DrawItemState.Selected) == DrawItemState.Selected)
             {
 
                 // Draw a different background color, and don't paint a focus rectangle.

@@ -372,9 +372,9 @@ namespace CyviTia.AddinUtils
         public static string UserConfigPathFromErrorMessage(ConfigurationException ex)
         {
             string path = string.Empty;
-            // The Filename property is used when present. The message text is parsed only as a
-            // fallback.
-            if (!string.IsNullOrEmpty(ex.Filename))
+            // The Filename property is used when it names a user.config file. The message text is
+            // parsed only as a fallback.
+            if (!string.IsNullOrEmpty(ex.Filename) && ex.Filename.EndsWith("user.config", StringComparison.OrdinalIgnoreCase))
             {
                 path = ex.Filename;
             }

@@ -57,5 +57,20 @@ namespace CyviTia.AddinUtils.Tests
             }
             Assert.Empty(outlook.Files("Outbox"));
         }
+
+        [Theory]
+        [InlineData("Outlook.exe.config", false)]
+        [InlineData("user.config", true)]
+        public void OnlyABrokenUserConfigIsDeletedForARestart(string fileName, bool deleted)
+        {
+            var path = Path.Combine(outlook.Mailbox, fileName);
+            File.WriteAllText(path, "<configuration><appSettings></configuration>");
+            // The test project does not reference System.Configuration, so the exception is made by name.
+            var ex = Activator.CreateInstance(Type.GetType("System.Configuration.ConfigurationErrorsException, System.Configuration, Version=4.0.0.0, Culture=neutral, PublicKeyToken=b03f5f7f11d50a3a"),
+                "Configuration system failed to initialize", path, 1);
+
+            Assert.Equal(deleted, typeof(ErrorHandler).GetMethod("HandlingConfigErrorRequiresRestart").Invoke(null, new[] { ex }));
+            Assert.Equal(deleted, !File.Exists(path));
+        }
     }
 }

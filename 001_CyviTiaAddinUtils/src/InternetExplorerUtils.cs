@@ -225,12 +225,12 @@ namespace CyviTia.AddinUtils
                                 // are left as they are, even if missing.
                                 if (RegManager.Read(pgSetup + @"\margin_bottom") == null)
                                 {
-                                    // Stored by Registry.SetValue from a double, so these values
-                                    // are written as strings.
-                                    Registry.SetValue(pgSetup, "margin_bottom", 0.75);
-                                    Registry.SetValue(pgSetup, "margin_left", 0.75);
-                                    Registry.SetValue(pgSetup, "margin_right", 0.75);
-                                    Registry.SetValue(pgSetup, "margin_top", 0.75);
+                                    // Written as strings with a decimal point, whatever the
+                                    // user's culture.
+                                    Registry.SetValue(pgSetup, "margin_bottom", "0.75");
+                                    Registry.SetValue(pgSetup, "margin_left", "0.75");
+                                    Registry.SetValue(pgSetup, "margin_right", "0.75");
+                                    Registry.SetValue(pgSetup, "margin_top", "0.75");
                                 }
                             }
                         }

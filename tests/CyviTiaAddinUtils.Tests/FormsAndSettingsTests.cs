@@ -1,5 +1,8 @@
 using System.Drawing;
+using System.Globalization;
+using System.Threading;
 using System.Windows.Forms;
+using Microsoft.Win32;
 using Xunit;
 
 namespace CyviTia.AddinUtils.Tests
@@ -19,6 +22,24 @@ namespace CyviTia.AddinUtils.Tests
 
                 Assert.Equal(Color.White.ToArgb(), bitmap.GetPixel(118, 38).ToArgb());
             }
+        }
+
+        [Fact]
+        public void BrowserMarginsAreWrittenWithADecimalPointInAnyCulture()
+        {
+            var pageSetup = @"HKEY_CURRENT_USER\Software\Microsoft\Internet Explorer\PageSetup";
+            Registry.CurrentUser.CreateSubKey(@"Software\Microsoft\Internet Explorer\PageSetup").DeleteValue("margin_bottom", false);
+            var culture = Thread.CurrentThread.CurrentCulture;
+            Thread.CurrentThread.CurrentCulture = new CultureInfo("de-DE");
+            try
+            {
+                InternetExplorerUtils.SetInternetExplorerMarginsIfNecessary();
+            }
+            finally
+            {
+                Thread.CurrentThread.CurrentCulture = culture;
+            }
+            Assert.Equal("0.75", Registry.GetValue(pageSetup, "margin_bottom", null));
         }
     }
 }

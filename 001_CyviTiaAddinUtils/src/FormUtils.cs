@@ -78,12 +78,13 @@ namespace CyviTia.AddinUtils
         public static void SaveSizeAndPosition(Form frm)
         {
             // Saved as enum and integer strings, so LoadSavedSizeAndPosition can read them back.
-            RegManager.Write(RegManager.RegKeyFormHeight, frm.Height.ToString());
-            RegManager.Write(RegManager.RegKeyFormLeft, frm.Left.ToString());
-            RegManager.Write(RegManager.RegKeyFormTop, frm.Top.ToString());
-            RegManager.Write(RegManager.RegKeyFormWidth, frm.Width.ToString());
-            // If the form is closed while minimised or maximised, the saved bounds are the ones
-            // Windows reports for that state.
+            // If the form is closed while minimised or maximised, the saved bounds are those it
+            // returns to when restored.
+            Rectangle bounds = frm.WindowState == FormWindowState.Normal ? frm.Bounds : frm.RestoreBounds;
+            RegManager.Write(RegManager.RegKeyFormHeight, bounds.Height.ToString());
+            RegManager.Write(RegManager.RegKeyFormLeft, bounds.Left.ToString());
+            RegManager.Write(RegManager.RegKeyFormTop, bounds.Top.ToString());
+            RegManager.Write(RegManager.RegKeyFormWidth, bounds.Width.ToString());
             RegManager.Write(RegManager.RegKeyFormWindowState, frm.WindowState.ToString());
         }
 

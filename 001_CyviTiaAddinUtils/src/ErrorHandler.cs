@@ -261,7 +261,7 @@ namespace CyviTia.AddinUtils
                 {
                     RequiresAltMessage = false;
                 }
-                else if (ex.InnerException.Message.Contains("The request was aborted: The request was cancelled."))
+                else if (ex.InnerException.Message.Contains("The request was aborted: The request was canceled."))
                 {
                     RequiresAltMessage = false;
                 }

@@ -209,7 +209,7 @@ namespace CyviTia.AddinUtils
         public static string OutlookBuild
         {
             get { return strOutlookBuild; }
-            set { outlookFullVersion = value; }
+            set { strOutlookBuild = value; }
         }
 
         public static string OutlookBitness

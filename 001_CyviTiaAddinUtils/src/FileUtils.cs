@@ -38,9 +38,9 @@ namespace CyviTia.AddinUtils
             {
                 // FileMode.Create truncates the file, so the seek to the end lands at position 0
                 // and the file is overwritten, not appended to.
-                FileStream fstream = new FileStream(name, FileMode.Create, FileAccess.Write) ;
+                using FileStream fstream = new FileStream(name, FileMode.Create, FileAccess.Write) ;
                 // A StreamWriter with no encoding argument writes UTF-8 without a byte order mark.
-                StreamWriter sw = new StreamWriter(fstream);
+                using StreamWriter sw = new StreamWriter(fstream);
                 sw.BaseStream.Seek(0, SeekOrigin.End);
                 sw.Write(text);
                 sw.Flush();

@@ -122,7 +122,10 @@ namespace CyviTia.AddinUtils
             _stringFlags.LineAlignment = StringAlignment.Center;
             // The text is centred on the whole tab, so an icon drawn afterwards at X+10 may
             // overlap long captions.
-            g.DrawString(_tabPage.Text, _tabFont, _textBrush, _tabBounds, new StringFormat(_stringFlags));
+            g.DrawString(_tabPage.Text, _tabFont, _textBrush, _tabBounds, _stringFlags);
+            _textBrush.Dispose();
+            _tabFont.Dispose();
+            _stringFlags.Dispose();
 
             // Image
             if (tabCtrl.TabPages[e.Index].ImageIndex >= 0)
@@ -204,6 +207,7 @@ namespace CyviTia.AddinUtils
             }
             // Modal, and TopMost keeps it in front of the host application window.
             frm.ShowDialog();
+            frm.Dispose();
         }
 
 

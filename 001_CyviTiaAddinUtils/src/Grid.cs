@@ -31,6 +31,8 @@ namespace CyviTia.AddinUtils
 
             e.Graphics.DrawString(strRowNumber, stFont,
             SystemBrushes.ControlText, aRect, stringFormat);
+            stFont.Dispose();
+            stringFormat.Dispose();
         }
 
     }

@@ -143,9 +143,8 @@ namespace CyviTia.AddinUtils
                                 {
                                     regKeyIExplorerPageSetup.SetValue("font", strInternetExplorerPreviousFont);
                                 }
-
-                                regKeyIExplorerPageSetup.Close();
                             }
+                            regKeyIExplorerPageSetup.Close();
                         }
                         regKeyInternetExplorer.Close();
                     }
@@ -232,9 +231,13 @@ namespace CyviTia.AddinUtils
                                     Registry.SetValue(pgSetup, "margin_right", "0.75");
                                     Registry.SetValue(pgSetup, "margin_top", "0.75");
                                 }
+                                regKeyIExplorerPageSetup.Close();
                             }
+                            regKeyInternetExplorer.Close();
                         }
+                        regKeyItm.Close();
                     }
+                    regKeySoftware.Close();
                 }
             }
             catch (Exception ex)

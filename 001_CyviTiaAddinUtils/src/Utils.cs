@@ -67,7 +67,7 @@ namespace CyviTia.AddinUtils
         public static string GetPathFromDialogBox(string defaultExtension)
         {
             //show the open file dialog box so the user can navigate to the database file
-            var openFileDB = new OpenFileDialog {DefaultExt = defaultExtension};
+            using var openFileDB = new OpenFileDialog {DefaultExt = defaultExtension};
             // The dialog result is not checked, so the return value is whatever FileName holds
             // after the user confirms or cancels.
             openFileDB.ShowDialog();
@@ -193,7 +193,7 @@ namespace CyviTia.AddinUtils
             bool isAdmin;
             try
             {
-                var user = WindowsIdentity.GetCurrent();
+                using var user = WindowsIdentity.GetCurrent();
                 var principal = new WindowsPrincipal(user);
                 isAdmin = principal.IsInRole(WindowsBuiltInRole.Administrator);
             }

@@ -33,7 +33,7 @@ namespace CyviTia.AddinUtils
             // The folder is resolved before the search, so it exists even when no message matches.
             tempFolder = PfTTempFolder(inbox);
             if (clearFolder) OLUtils.DeleteAllItemsInFolder(tempFolder);
-            MailItem mail = null;
+            object mail = null;
             try
             {
                 // Single quotes are doubled so the address stays inside the quoted filter literal;
@@ -44,7 +44,8 @@ namespace CyviTia.AddinUtils
                     MessageBox.Show("No matching emails found for " + emailAddress);
                     return false;
                 }
-                CopyToTempFolder(mail, tempFolder);
+                // Only mail items are copied: a meeting request or report from the sender is skipped.
+                if (mail is MailItem) CopyToTempFolder((MailItem)mail, tempFolder);
                 // Cleared so the first pass of the loop does not release the item just copied,
                 // which this method never released.
                 mail = null;
@@ -57,9 +58,9 @@ namespace CyviTia.AddinUtils
                     // FindNext continues the search started by Find on this same Items object, so
                     // InboxItems must not be replaced while looping.
                     mail = InboxItems.FindNext();
-                    if (mail != null)
+                    if (mail is MailItem)
                     {
-                        CopyToTempFolder(mail, tempFolder);
+                        CopyToTempFolder((MailItem)mail, tempFolder);
                     }
                 } while (mail != null);
 

@@ -733,14 +733,14 @@ namespace CyviTia.AddinUtils
 
         /// <summary>
         /// Each pass fetches olFolder.Items fresh and deletes its first entry, so the loop ends
-        /// only once the live Count reaches 0. An empty folder skips the loop entirely. Only items
-        /// that cast to MailItem can be removed this way.
+        /// only once the live Count reaches 0. An empty folder skips the loop entirely. Items of
+        /// any type (mail, meeting request, report) are removed this way.
         /// </summary>
         public static void DeleteAllItemsInFolder(Microsoft.Office.Interop.Outlook.MAPIFolder olFolder)
         {
             Microsoft.Office.Interop.Outlook.Items items = olFolder.Items;
 
-            Microsoft.Office.Interop.Outlook.MailItem mailItem = null;
+            dynamic mailItem = null;
             while (olFolder.Items.Count > 0)
             {
                 // GetFirst is called on a new Items collection every pass, so the order depends on

@@ -184,7 +184,20 @@ namespace Microsoft.Office.Interop.Outlook
         public string PrimarySmtpAddress { get; }
     }
 
-    public class MeetingItem { public string Subject { get; } }
+    /// <summary>A meeting request: an .eml file with a text/calendar part whose METHOD is REQUEST.</summary>
+    public class MeetingItem
+    {
+        readonly MailItem message;
+        internal MeetingItem(MailItem message) { this.message = message; }
+
+        internal static bool IsMeetingRequest(string file) =>
+            file.EndsWith(".eml", StringComparison.OrdinalIgnoreCase)
+            && System.Text.RegularExpressions.Regex.IsMatch(File.ReadAllText(file), @"(?ims)^Content-Type:\s*text/calendar\b.*^METHOD:REQUEST\s*$");
+
+        public string Subject => message.Subject;
+        public string SenderEmailAddress => message.SenderEmailAddress;
+        public void Delete() => message.Delete();
+    }
     public class AppointmentItem { }
     public class ContactItem { }
     public class JournalItem { }

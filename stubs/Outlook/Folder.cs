@@ -1,5 +1,5 @@
 // Stand-in for Microsoft Office Outlook's interop assembly: folders are directories of the mailbox folder, their
-// items the .eml and .msg files in them; views are kept in memory.
+// items the .eml and .msg files in them (a meeting request .eml is a MeetingItem); views are kept in memory.
 using System;
 using System.Collections;
 using System.Collections.Generic;
@@ -23,7 +23,7 @@ namespace Microsoft.Office.Interop.Outlook
 
         public string Name => Path.GetFileName(Dir);
         public string FullFolderPath => @"\\" + Path.GetFileName(App.Root) + Dir.Substring(App.Root.Length).Replace('/', '\\');
-        public Items Items => new Items(Directory.GetFiles(Dir).Where(MailItem.IsItemFile).OrderBy(f => f, StringComparer.Ordinal).Select(f => new MailItem(App, f, this)));
+        public Items Items => new Items(Directory.GetFiles(Dir).Where(MailItem.IsItemFile).OrderBy(f => f, StringComparer.Ordinal).Select(f => MeetingItem.IsMeetingRequest(f) ? (object)new MeetingItem(new MailItem(App, f, this)) : new MailItem(App, f, this)));
         public Folders Folders => new Folders(this);
         public Views Views => App.ViewsOf(Dir);
         public View CurrentView => Views.First();
@@ -65,11 +65,11 @@ namespace Microsoft.Office.Interop.Outlook
     /// <summary>The items of a folder as they were when Folder.Items was read.</summary>
     public class Items : IEnumerable
     {
-        readonly List<MailItem> items;
+        readonly List<object> items;
         string findProperty, findValue;
         int findNext;
 
-        internal Items(IEnumerable<MailItem> items) { this.items = items.ToList(); }
+        internal Items(IEnumerable<object> items) { this.items = items.ToList(); }
 
         public int Count => items.Count;
         public object this[object Index] => items[Convert.ToInt32(Index) - 1];
@@ -90,11 +90,11 @@ namespace Microsoft.Office.Interop.Outlook
 
         public dynamic FindNext()
         {
-            var property = findProperty == null ? null : typeof(MailItem).GetProperty(findProperty);
-            while (property != null && findNext < items.Count)
+            while (findProperty != null && findNext < items.Count)
             {
                 var item = items[findNext++];
-                if (string.Equals(Convert.ToString(property.GetValue(item)), findValue, StringComparison.OrdinalIgnoreCase)) return item;
+                var property = item.GetType().GetProperty(findProperty);
+                if (property != null && string.Equals(Convert.ToString(property.GetValue(item)), findValue, StringComparison.OrdinalIgnoreCase)) return item;
             }
             return null;
         }

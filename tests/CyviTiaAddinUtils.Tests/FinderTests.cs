@@ -89,5 +89,23 @@ namespace CyviTia.AddinUtils.Tests
                 Assert.Equal(new[] { ": No matching emails found for nobody@example.com" }, dialogs.Shown);
             }
         }
+
+        // A meeting request from the sender, in the inbox (the search meets it) or in the temp folder (clearing meets it).
+        [Theory]
+        [InlineData("")]
+        [InlineData("PfT temp folder")]
+        public void FindCopiesTheSendersMailsPastAMeetingRequest(string meetingFolder)
+        {
+            var meeting = System.IO.Path.Combine(outlook.Mailbox, "Inbox", meetingFolder, "02 Meeting request.eml");
+            System.IO.Directory.CreateDirectory(System.IO.Path.GetDirectoryName(meeting));
+            System.IO.File.WriteAllText(meeting, string.Join("\r\n",
+                "From: \"Jane Smith\" <jane@example.com>", "To: \"Bob Jones\" <bob@example.com>", "Subject: Contract review",
+                "Date: Tue, 12 Mar 2024 09:00:00 +0000", "MIME-Version: 1.0", "Content-Type: text/calendar; method=REQUEST; charset=utf-8", "",
+                "BEGIN:VCALENDAR", "METHOD:REQUEST", "BEGIN:VEVENT", "SUMMARY:Contract review", "DTSTART:20240315T100000Z", "END:VEVENT", "END:VCALENDAR", ""));
+
+            Assert.True(EmailFinder.Find("jane@example.com", true));
+
+            Assert.Equal(2, outlook.Files(System.IO.Path.Combine("Inbox", "PfT temp folder")).Length);
+        }
     }
 }

@@ -46,8 +46,8 @@ namespace CyviTia.AddinUtils
                 }
                 // Only mail items are copied: a meeting request or report from the sender is skipped.
                 if (mail is MailItem) CopyToTempFolder((MailItem)mail, tempFolder);
-                // Cleared so the first pass of the loop does not release the item just copied,
-                // which this method never released.
+                // Released here and cleared, so the first pass of the loop does not release it again.
+                if (System.Runtime.InteropServices.Marshal.IsComObject(mail)) System.Runtime.InteropServices.Marshal.ReleaseComObject(mail);
                 mail = null;
 
                 do
@@ -84,7 +84,9 @@ namespace CyviTia.AddinUtils
             // Copying first and moving the copy leaves the original in the inbox; the duplicate
             // ends up in the target folder.
             MailItem originalMailItem = olMail.Copy();
-            originalMailItem.Move(destinationFolder);
+            object movedMailItem = originalMailItem.Move(destinationFolder);
+            if (System.Runtime.InteropServices.Marshal.IsComObject(movedMailItem)) System.Runtime.InteropServices.Marshal.ReleaseComObject(movedMailItem);
+            if (System.Runtime.InteropServices.Marshal.IsComObject(originalMailItem)) System.Runtime.InteropServices.Marshal.ReleaseComObject(originalMailItem);
         }
 
         public static void ExplorerSearch(string searchCriteria)

@@ -62,8 +62,8 @@ namespace CyviTia.AddinUtils
         }
 
         /// <summary>
-        /// The view is read but never released here. If a step fails, the missing part stays empty
-        /// in the returned text.
+        /// The view, folder and explorer are released on both paths. If a step fails, the missing
+        /// part stays empty in the returned text.
         /// </summary>
         public static string CurrentFolderAndViewName()
         {
@@ -84,6 +84,8 @@ namespace CyviTia.AddinUtils
             {
                 Log.Error(ex);
             }
+            if (view != null)
+                if (Marshal.IsComObject(view)) Marshal.ReleaseComObject(view);
             if (folder != null)
                 if (Marshal.IsComObject(folder)) Marshal.ReleaseComObject(folder);
             if (explorer != null)
@@ -320,8 +322,7 @@ namespace CyviTia.AddinUtils
         }
 
         /// <summary>
-        /// Only the exact name "Explorer" is matched here. A window reported as "ExplorerClass"
-        /// falls to the default branch and gives null, unlike in GetCurrentOutlookItem.
+        /// As in GetCurrentOutlookItem, both "Explorer" and "ExplorerClass" are matched here.
         /// </summary>
         public static Selection GetSelection()
         {
@@ -333,6 +334,7 @@ namespace CyviTia.AddinUtils
                 case "Inspector":
                     return null;
                 case "Explorer":
+                case "ExplorerClass":
                     if (Info.OutlookApplication.ActiveExplorer().Selection.Count > 0)
                     {
                         return Info.OutlookApplication.ActiveExplorer().Selection;
@@ -344,7 +346,7 @@ namespace CyviTia.AddinUtils
         }
 
         /// <summary>
-        /// Only the exact name "Inspector" counts. An "InspectorClass" name returns false.
+        /// As in GetCurrentOutlookItem, both "Inspector" and "InspectorClass" count.
         /// </summary>
         public static bool IsInspectorActive()
         {
@@ -354,6 +356,7 @@ namespace CyviTia.AddinUtils
             switch (activeWindowType)
             {
                 case "Inspector":
+                case "InspectorClass":
                    return true;
                 default:
                     return false;
@@ -365,6 +368,8 @@ namespace CyviTia.AddinUtils
             OlItemType? itemType = null;
             var folder = CurrentFolder;
             itemType = folder.DefaultItemType;
+            if (folder != null)
+                if (Marshal.IsComObject(folder)) Marshal.ReleaseComObject(folder);
             if (itemType == OlItemType.olMailItem)
             {
                 Selection selection = GetSelection();
@@ -652,7 +657,7 @@ namespace CyviTia.AddinUtils
 
         public static bool IsValidEmailAddress(string emailAddress)
         {
-            var match = Regex.Match(emailAddress, @"^[\w\.=-]*@[a-zA-Z0-9][\w\.-]*[a-zA-Z0-9]\.[a-zA-Z][a-zA-Z\.]*[a-zA-Z]$");
+            var match = Regex.Match(emailAddress, @"^[\w\.=+-]+@[a-zA-Z0-9][\w\.-]*[a-zA-Z0-9]\.[a-zA-Z][a-zA-Z\.]*[a-zA-Z]$");
             if (match.Success)
             {
                 return true;

@@ -263,23 +263,31 @@ namespace CyviTia.AddinUtils
             OL.Attachments attachments = oMail.Attachments;
             int n = 0;
 
-            // For plain-text mail the embedded check is skipped and every attachment is counted.
-            if (oMail.BodyFormat == OL.OlBodyFormat.olFormatPlain)
+            try
             {
-                // If this is plaintext, there are no inline attachments.
-                return attachments.Count;
-            }
-            else
-            {
-                foreach (OL.Attachment oAttachment in attachments)
+                // For plain-text mail the embedded check is skipped and every attachment is counted.
+                if (oMail.BodyFormat == OL.OlBodyFormat.olFormatPlain)
                 {
-                    if (!AttachmentIsEmbedded(oAttachment))
-                    {
-                        n++;
-                    }
+                    // If this is plaintext, there are no inline attachments.
+                    return attachments.Count;
                 }
+                else
+                {
+                    foreach (OL.Attachment oAttachment in attachments)
+                    {
+                        if (!AttachmentIsEmbedded(oAttachment))
+                        {
+                            n++;
+                        }
+                    }
 
-                return n;
+                    return n;
+                }
+            }
+            finally
+            {
+                // Per Microsoft's guidelines, to prevent memory leaks.
+                if (attachments != null) if (Marshal.IsComObject(attachments)) Marshal.ReleaseComObject(attachments);
             }
         }
 
@@ -356,7 +364,7 @@ namespace CyviTia.AddinUtils
                 {
                     for (int i = 1; i <= oAttachments.Count; i++)
                     {
-                        if (!AttachmentIsEmbedded(oMail.Attachments[i]))
+                        if (!AttachmentIsEmbedded(oAttachments[i]))
                         {
                             if (countNonEmbeddedAttachments > 0 && countNonEmbeddedAttachments < oAttachments.Count)
                             {
@@ -365,7 +373,7 @@ namespace CyviTia.AddinUtils
                             // The file name and the display name are HTML-encoded so that quotes
                             // or angle brackets in them cannot break the href attribute or the
                             // link text.
-                            strResult += "<a href=" + Strings.Chr(34).ToString() + System.Net.WebUtility.HtmlEncode(oMail.Attachments[i].FileName) + Strings.Chr(34).ToString() + ">" + System.Net.WebUtility.HtmlEncode(oMail.Attachments[i].DisplayName) + "</a>";
+                            strResult += "<a href=" + Strings.Chr(34).ToString() + System.Net.WebUtility.HtmlEncode(oAttachments[i].FileName) + Strings.Chr(34).ToString() + ">" + System.Net.WebUtility.HtmlEncode(oAttachments[i].DisplayName) + "</a>";
                             countNonEmbeddedAttachments += 1;
                         }
                     }
@@ -499,7 +507,7 @@ namespace CyviTia.AddinUtils
         {
             if (strLine.Contains("&nbsp;"))
             {
-                strLine = strLine.Replace("&nbsp;", "");
+                strLine = strLine.Replace("&nbsp;", " ");
             }
         }
 

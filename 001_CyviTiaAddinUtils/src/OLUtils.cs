@@ -445,7 +445,7 @@ namespace CyviTia.AddinUtils
                     return true;
                 string activeWindowType = Information.TypeName(Info.OutlookApplication.ActiveWindow());
 
-                if (activeWindowType == "Explorer")
+                if (activeWindowType == "Explorer" || activeWindowType == "ExplorerClass")
                     return true;
                 return false;
             }
@@ -469,7 +469,7 @@ namespace CyviTia.AddinUtils
 
                 string activeWindowType = Information.TypeName(Info.OutlookApplication.ActiveWindow());
 
-                if (activeWindowType == "Inspector")
+                if (activeWindowType == "Inspector" || activeWindowType == "InspectorClass")
                     return true;
                 return false;
             }
@@ -497,6 +497,7 @@ namespace CyviTia.AddinUtils
                 switch (activeWindowType)
                 {
                     case "Inspector":
+                    case "InspectorClass":
                         try
                         {
                             outlookItem = Info.OutlookApplication.ActiveInspector().CurrentItem;
@@ -507,6 +508,7 @@ namespace CyviTia.AddinUtils
                         }
                         break;
                     case "Explorer":
+                    case "ExplorerClass":
                         if (Info.OutlookApplication.ActiveExplorer().Selection.Count > 0)
                         {
                             try

@@ -659,7 +659,7 @@ namespace CyviTia.AddinUtils
 
         public static bool IsValidEmailAddress(string emailAddress)
         {
-            var match = Regex.Match(emailAddress, @"^[\w\.=+-]+@[a-zA-Z0-9][\w\.-]*[a-zA-Z0-9]\.[a-zA-Z][a-zA-Z\.]*[a-zA-Z]$");
+            var match = Regex.Match(emailAddress, @"^[\w\.=-]*@[a-zA-Z0-9][\w\.-]*[a-zA-Z0-9]\.[a-zA-Z][a-zA-Z\.]*[a-zA-Z]$");
             if (match.Success)
             {
                 return true;

@@ -18,6 +18,7 @@ namespace CyviTia.AddinUtils
         {
             Application oWord = null;
             Document oPostsSorted = null;
+            _Application wordApp = null;
             object _missing = Type.Missing;
             try
             {
@@ -36,7 +37,7 @@ namespace CyviTia.AddinUtils
                 // it.
                 oPostsSorted.Range(ref _missing, ref _missing).Paste();
                 
-                var wordApp = (_Application)new Application();
+                wordApp = (_Application)new Application();
                 wordApp.Visible = false;
                 object _missingObj = System.Reflection.Missing.Value;
 
@@ -47,12 +48,15 @@ namespace CyviTia.AddinUtils
                 {
                     //Get the header range and add the header details.
                     Microsoft.Office.Interop.Word.Range footerRange = wordSection.Headers[WdHeaderFooterIndex.wdHeaderFooterPrimary].Range;
-                    footerRange.Fields.Add(footerRange, WdFieldType.wdFieldPage, 
-                        ref _missing, ref _missing);
                     footerRange.ParagraphFormat.Alignment = WdParagraphAlignment.wdAlignParagraphCenter;
                     footerRange.Font.ColorIndex = WdColorIndex.wdBlue;
                     footerRange.Font.Size = 10;
                     footerRange.Text = "Header text goes here";
+                    // The page field goes in after the text, because setting the text replaces
+                    // the whole range.
+                    footerRange.Collapse(WdCollapseDirection.wdCollapseEnd);
+                    footerRange.Fields.Add(footerRange, WdFieldType.wdFieldPage, 
+                        ref _missing, ref _missing);
                 }
 
                 foreach (Microsoft.Office.Interop.Word.Section wordSection in aDoc.Sections)
@@ -65,9 +69,8 @@ namespace CyviTia.AddinUtils
                     footerRange.ParagraphFormat.Alignment = WdParagraphAlignment.wdAlignParagraphCenter;
                     footerRange.Text = "Footer text goes here";
                 }
-                // No format is given, so the HTML is stored as plain text and pastes as its
-                // source.
-                Clipboard.SetText(HTMLBuilder.HTMLOpeningBlock);
+                // The HTML format makes Paste render the markup, as for the first document.
+                Clipboard.SetText(HTMLBuilder.HTMLOpeningBlock, TextDataFormat.Html);
 
                 aDoc.Content.SetRange(0, 0);
                 aDoc.Content.Paste();
@@ -86,7 +89,9 @@ namespace CyviTia.AddinUtils
                 aPara2.Range.InsertParagraphAfter();
 
                 //Set variables to add and position a table in the Word document.
-                var aTable = aDoc.Tables.Add(aPara1.Range, 5, 5, ref _missingObj, ref _missingObj);
+                // The table replaces the range it is given, so it goes in a new last paragraph
+                // rather than over the first heading.
+                var aTable = aDoc.Tables.Add(aDoc.Content.Paragraphs.Add(ref _missingObj).Range, 5, 5, ref _missingObj, ref _missingObj);
 
                 // Set table borders
                 aTable.Borders.Enable = 1;
@@ -128,8 +133,8 @@ namespace CyviTia.AddinUtils
                     ref _missing, ref _missing, ref _missing);
                 ((_Document)aDoc).Close(ref _missingObj, ref _missingObj, ref _missingObj);
                 aDoc = null;
-                // Close and Quit run only when every earlier step succeeds. The catch closes
-                // neither instance.
+                // Close and Quit run only when every earlier step succeeds. Otherwise the catch
+                // quits the hidden instance; the visible one is left to the user.
                 wordApp.Quit(ref _missingObj, ref _missingObj, ref _missingObj);
                 wordApp = null;
 
@@ -137,6 +142,9 @@ namespace CyviTia.AddinUtils
             }
             catch (Exception ex)
             {
+                // Quit without saving, so no hidden Word is left running or waiting on a prompt.
+                object doNotSave = false;
+                if (wordApp != null) wordApp.Quit(ref doNotSave, ref _missing, ref _missing);
                 MessageBox.Show(ex.Message);
             }
         }
@@ -162,7 +170,7 @@ namespace CyviTia.AddinUtils
             draftName = draftName.Replace(":", "_");
 
             //no problem with name
-            if (Regex.IsMatch(draftName, @"^(?!\d)\w{ 1,40}$"))
+            if (Regex.IsMatch(draftName, @"^(?!\d)\w{1,40}$"))
             {
                 returnString = draftName;
                 return returnString;
@@ -185,6 +193,12 @@ namespace CyviTia.AddinUtils
             if (draftName.Length > 39)
             {
                 draftName = draftName.Substring(0, 39);
+            }
+
+            // A bookmark name must not start with a digit, so such a name gets a leading letter.
+            if (draftName.Length > 0 && char.IsDigit(draftName[0]))
+            {
+                draftName = "B" + draftName;
             }
 
             returnString = draftName;
@@ -287,7 +301,7 @@ namespace CyviTia.AddinUtils
                 //final paragraph mark
                 finalParagraph.Range.InsertParagraphAfter();
                 var paraRange = finalParagraph.Range;
-                paraRange.Hyperlinks.Add(paraRange, "#MessageList", Type.Missing, Type.Missing, text, Type.Missing);
+                paraRange.Hyperlinks.Add(paraRange, addressForJump, Type.Missing, Type.Missing, text, Type.Missing);
             }
             catch (Exception ex)
             {

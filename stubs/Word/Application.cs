@@ -11,14 +11,17 @@ namespace Microsoft.Office.Interop.Word
         public Documents Documents { get; }
         public bool Visible { get; set; }
 
-        public _Application() { Documents = new Documents(); }
+        /// <summary>The instances not yet quit, as Word's processes would show (not a member of Word's own).</summary>
+        public static readonly List<_Application> Running = new List<_Application>();
+
+        public _Application() { Documents = new Documents(); Running.Add(this); }
 
         public Document ActiveDocument => Documents.List.Count > 0 ? Documents.List[Documents.List.Count - 1]
             : throw new COMException("This command is not available because no document is open.");
 
         public Selection Selection => ActiveDocument.ActiveWindow.Selection;
 
-        public void Quit(object SaveChanges = null, object OriginalFormat = null, object RouteDocument = null) => Documents.List.Clear();
+        public void Quit(object SaveChanges = null, object OriginalFormat = null, object RouteDocument = null) { Documents.List.Clear(); Running.Remove(this); }
 
         public void Quit(ref object SaveChanges, ref object OriginalFormat, ref object RouteDocument) => Quit();
     }

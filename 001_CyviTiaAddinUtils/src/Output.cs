@@ -1375,7 +1375,10 @@ namespace CyviTia.AddinUtils
             StringBuilder sb = new StringBuilder();
             switch (PfTOptions.SelectedFileNameFormatOption)
             {
+                // An attachment has no recipients of its own, so each "to name" option names it as
+                // the same option without the recipients does.
                 case PfTOptions.FileNameOption.StandardShortDateSenderName:
+                case PfTOptions.FileNameOption.StandardShortDateSenderNameToName:
                     sb.Append(Utils.DateTimeAsStringInLocalFormat(attachment.SentOn));
                     sb.Append(" ");
                     // The colon-like character is not the ASCII colon, so it can stay in a file
@@ -1392,6 +1395,7 @@ namespace CyviTia.AddinUtils
                     sb.Append(attachment.FileName);
                     break;
                 case PfTOptions.FileNameOption.SortableDateSenderName:
+                case PfTOptions.FileNameOption.SortableDateSenderNameToName:
                     sb.Append(attachment.SentOn.Year.ToString());
                     sb.Append("-");
                     sb.Append(attachment.SentOn.Month.ToString());

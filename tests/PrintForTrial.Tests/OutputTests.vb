@@ -154,6 +154,21 @@ Public Class OutputTests
         Assert.Equal(3, RegManager.IntFromRegValue(RegManager.RegKeyEvalsUsed))
     End Sub
 
+    <Theory>
+    <InlineData("YYYYY-MM-DD from Name to Name")>
+    <InlineData("DD-MMM-YYYY from Name to Name")>
+    Public Sub FileNamesFromAndToStillNameTheCopiedAttachmentAndItsLink(fileNameFormat As String)
+        Open()
+        frm.optMultipleDocuments.Checked = True
+        frm.cmboFileNameFormat.Text = fileNameFormat
+        Dim folder = NewFolder("names")
+        Output(frm.btnHTML, folder, DialogResult.Yes)
+
+        Dim attachment = Assert.Single(Files(folder), Function(f) f.EndsWith("Attachment from Jane Smith꞉ draft-contract.txt"))
+        Dim message = Files(folder).Single(Function(f) f.EndsWith(".html") AndAlso f <> "CoverPage.html")
+        Assert.Contains("<a href=""" & attachment & """>", Net.WebUtility.HtmlDecode(IO.File.ReadAllText(IO.Path.Combine(folder, message))))
+    End Sub
+
     <Fact>
     Public Sub WordAndPdfOneDocumentGoThroughWordWithPageBreaksNumbersAndAttachments()
         Open()

@@ -208,7 +208,7 @@ namespace CyviTia.AddinUtils
 
                 FeedbackAndLog("Creating new Word document");
 
-                string fileName = Utils.GetFilenameWithoutIllegalCharacters(PfTOptions.SelectedTitleText + ".doc");
+                string fileName = UserSelectedOutputFolderPath + @"\" + Utils.GetFilenameWithoutIllegalCharacters(PfTOptions.SelectedTitleText + ".doc");
                 oDoc = ProcessAsSingleWordFileWithAttachments(oWord, fileName);
                 oDoc = WordUtils.DocumentWithSinglespacingAndSpaceBeforeAndAfterParagraphaRemoved(oDoc);
                 if (PfTOptions.ShowPageNumbering)
@@ -221,14 +221,15 @@ namespace CyviTia.AddinUtils
                 // written.
                 oDoc.ExportAsFixedFormat(outputPath, Word.WdExportFormat.wdExportFormatPDF, true, Word.WdExportOptimizeFor.wdExportOptimizeForPrint, Word.WdExportRange.wdExportAllDocument, 1, 1, Word.WdExportItem.wdExportDocumentContent, false, true, Word.WdExportCreateBookmarks.wdExportCreateWordBookmarks, true, true, false, Type.Missing);
                 // The document is closed without saving, because only the exported PDF is wanted.
-                // Quit then ends the Word instance created above; the finally block only releases
-                // the managed references.
+                // Quit then ends the Word instance created above (the catch ends it after an
+                // error); the finally block only releases the managed references.
                 oDoc.Close(false, Type.Missing, Type.Missing);
                 oWord.Quit(Type.Missing, Type.Missing, Type.Missing);
             }
             catch (Exception ex)
             {
                 Log.Error(ex);
+                if (oWord != null) oWord.Quit(false, Type.Missing, Type.Missing);
             }
             finally
             {
@@ -267,6 +268,8 @@ namespace CyviTia.AddinUtils
             }
             catch (Exception ex)
             {
+                // The hidden Word is quit without saving, so it is not left running.
+                if (oWord != null) oWord.Quit(false, Type.Missing, Type.Missing);
                 // Word's message text is matched here, so this check depends on the wording of
                 // Word's own error message.
                 if (ex.Message.StartsWith("Word cannot save this file because it is already open elsewhere."))
@@ -609,26 +612,32 @@ namespace CyviTia.AddinUtils
             // PDF output.
             oWord = CreateWordObjectIfNeeded();
 
-            // Do cover page first if necessary
-            CreateCoverPageAsFile(oWord);
-
-            // Constuct the file name for each file using the chosen format
-            int messageCount = 0;
-            // Export each of the messages
-            foreach (CyviTia.AddinUtils.DataSets.Correspondence.MessagesRow message in SelectedCorrespondence.dsCorrespondence.Messages)
+            try
             {
-                // Rows without any HTML before the body are skipped and do not count towards the
-                // numbering or the licence limit.
-                if (message.Selected && !string.IsNullOrEmpty(message.HtmlBeforeBody))
+                // Do cover page first if necessary
+                CreateCoverPageAsFile(oWord);
+
+                // Constuct the file name for each file using the chosen format
+                int messageCount = 0;
+                // Export each of the messages
+                foreach (CyviTia.AddinUtils.DataSets.Correspondence.MessagesRow message in SelectedCorrespondence.dsCorrespondence.Messages)
                 {
-                    // The count is incremented before saving, so the first file passed on is
-                    // number 1. This matches the one-based licence check.
-                    messageCount++;
-                    SaveMessageAsFile(oWord, messageCount, message);
+                    // Rows without any HTML before the body are skipped and do not count towards the
+                    // numbering or the licence limit.
+                    if (message.Selected && !string.IsNullOrEmpty(message.HtmlBeforeBody))
+                    {
+                        // The count is incremented before saving, so the first file passed on is
+                        // number 1. This matches the one-based licence check.
+                        messageCount++;
+                        SaveMessageAsFile(oWord, messageCount, message);
+                    }
                 }
             }
-
-            QuitWordIfNecessary(oWord);
+            finally
+            {
+                // Word is quit even when an error escapes, so no hidden instance is left running.
+                QuitWordIfNecessary(oWord);
+            }
 
             // Open explorer for output display
             ShowFilesInExplorer();

@@ -12,7 +12,6 @@ Public Class OutputTests
     Private ReadOnly addin As New AddinModule()
     Private ReadOnly outFolder As String = IO.Path.Combine(IO.Path.GetTempPath(), "PfTOutput")
     Private ReadOnly explorerLog As String = IO.Path.Combine(IO.Path.GetTempPath(), "PfTOutput-explorer.txt")
-    Private ReadOnly pdfSource As String = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "Record of an email chain.doc")
     Private frm As frmP4TMain
 
     Public Sub New()
@@ -31,7 +30,6 @@ Public Class OutputTests
     Public Sub Dispose() Implements IDisposable.Dispose
         If Not frm.IsDisposed Then frm.Dispose()
         RegManager.Write(RegManager.RegKeyEvalsUsed, Nothing)
-        IO.File.Delete(pdfSource)
         IO.File.Delete(explorerLog)
         If IO.Directory.Exists(outFolder) Then IO.Directory.Delete(outFolder, True)
     End Sub

@@ -956,9 +956,9 @@ namespace CyviTia.AddinUtils
             StringBuilder sb = new StringBuilder();
             sb.Append(dt.Year.ToString());
             sb.Append("-");
-            sb.Append(dt.Month.ToString());
+            sb.Append(dt.Month.ToString("00"));
             sb.Append("-");
-            sb.Append(dt.Day.ToString());
+            sb.Append(dt.Day.ToString("00"));
             sb.Append(" ");
             sb.Append(dt.ToString("t"));
             return sb.ToString();
@@ -1407,13 +1407,13 @@ namespace CyviTia.AddinUtils
                 case PfTOptions.FileNameOption.SortableDateSenderNameToName:
                     sb.Append(attachment.SentOn.Year.ToString());
                     sb.Append("-");
-                    sb.Append(attachment.SentOn.Month.ToString());
+                    sb.Append(attachment.SentOn.Month.ToString("00"));
                     sb.Append("-");
-                    sb.Append(attachment.SentOn.Day.ToString());
+                    sb.Append(attachment.SentOn.Day.ToString("00"));
                     sb.Append(" at ");
-                    sb.Append(attachment.SentOn.Hour.ToString());
+                    sb.Append(attachment.SentOn.Hour.ToString("00"));
                     sb.Append(":");
-                    sb.Append(attachment.SentOn.Minute.ToString());
+                    sb.Append(attachment.SentOn.Minute.ToString("00"));
                     sb.Append(" ");
                     sb.Append("Attachment from " + attachment.From);
                     sb.Append("꞉ ");

@@ -628,7 +628,7 @@ namespace CyviTia.AddinUtils
                 string FromText = string.Empty;
                 // If the mail was sent on behalf of someone, the represented name is shown rather
                 // than the sender.
-                if (oMail.SenderName != oMail.SentOnBehalfOfName)
+                if (!string.IsNullOrEmpty(oMail.SentOnBehalfOfName) && oMail.SenderName != oMail.SentOnBehalfOfName)
                 {
                     FromText = oMail.SentOnBehalfOfName;
                 }
@@ -708,6 +708,7 @@ namespace CyviTia.AddinUtils
                     {
                         MessageBuilder.AppendLine("Categories:     " + oMail.Categories + "<BR/>");
                     }
+                    MessageBuilder.AppendLine(strTahomaStyleEnd);
                 }
                 MessageBuilder.AppendLine("<BR/>");
                 MessageBuilder.AppendLine("<BR/>");

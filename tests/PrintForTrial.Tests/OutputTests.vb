@@ -128,14 +128,14 @@ Public Class OutputTests
         frm.chkCSV.Checked = True
         frm.chkNewPage.Checked = True
         SelectedCorrespondence.dsCorrespondence.SetSelectedValueOfMessagesFrom("Carol White", False)
-        Dim attachment = "2024-3-11 at 9꞉0 Attachment from Jane Smith꞉ draft-contract.txt"
+        Dim attachment = "2024-03-11 at 09꞉00 Attachment from Jane Smith꞉ draft-contract.txt"
         Dim folders As New List(Of String)
         For Each run In {(frm.btnHTML, ".html"), (frm.btnWord, ".doc"), (frm.btnPDF, ".pdf")}
             frm.cmboCSV.SelectedIndex = folders.Count
             folders.Add(NewFolder(run.Item2.Substring(1)))
             Assert.Equal(2, Output(run.Item1, folders.Last, DialogResult.Yes).Count)
 
-            Dim message = IO.Path.Combine(folders.Last, "2024-3-11 09꞉00 from Jane Smith" & run.Item2)
+            Dim message = IO.Path.Combine(folders.Last, "2024-03-11 09꞉00 from Jane Smith" & run.Item2)
             Assert.Equal({"CoverPage" & run.Item2, IO.Path.GetFileName(message), attachment, "Message List.csv"}.OrderBy(Function(f) f, StringComparer.Ordinal), Files(folders.Last))
             Dim text = If(run.Item2 = ".pdf", PdfText(message), Net.WebUtility.HtmlDecode(IO.File.ReadAllText(message)))
             Assert.Contains("Please find attached the draft contract", text)

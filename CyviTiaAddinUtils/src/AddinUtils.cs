@@ -8,7 +8,7 @@ namespace CyviTia.AddinUtils
         {
             // Error handling is set up first so that failures in the later Init calls can be
             // reported; the other modules follow in this fixed order.
-            ErrorHandler.Initit(olApp);
+            ErrorHandler.Init(olApp);
             Info.Init(olApp,addinInfo); 
             Log.Init(); 
             DateUtils.Init();

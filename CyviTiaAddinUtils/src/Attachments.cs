@@ -11,22 +11,22 @@ namespace CyviTia.AddinUtils
     {
         public static string AttachmentsAsHtmlLinks(Outlook.Attachments olAttachments)
         {
-            StringBuilder sbAttachmentSubject = new StringBuilder();
+            StringBuilder sbAttachmentLinks = new StringBuilder();
 
             // Outlook collections are 1-based, so i runs from 1 to Count inclusive; an empty
             // collection gives an empty string.
             for (int i = 1; i < olAttachments.Count + 1; i++)
             {
-                sbAttachmentSubject.Append(AttachmentInHtmlLink(olAttachments[i]));
+                sbAttachmentLinks.Append(AttachmentInHtmlLink(olAttachments[i]));
                 // A separator goes between items only, so three attachments give "a, b, c" with no
                 // trailing comma.
                 if (olAttachments.Count > 1 && i < olAttachments.Count)
                 {
-                    sbAttachmentSubject.Append(", ");
+                    sbAttachmentLinks.Append(", ");
                 }
             }
 
-            return sbAttachmentSubject.ToString();
+            return sbAttachmentLinks.ToString();
         }
 
         #region AttachmentInHtmlLink ...

@@ -31,27 +31,27 @@ namespace CyviTia.AddinUtils
 		public static bool HasInternetConnection()
 		{
 			//Check whether net connection exists
-			System.Uri Url = new System.Uri("http://www.vendor.example");
-			System.Net.WebRequest WebRequest = null;
-			System.Net.WebResponse WebResponse;
+			System.Uri url = new System.Uri("http://www.vendor.example");
+			System.Net.WebRequest request = null;
+			System.Net.WebResponse response;
 			try
 			{
-				WebRequest = System.Net.WebRequest.Create(Url);
-				WebRequest.Timeout = 3000;
+				request = System.Net.WebRequest.Create(url);
+				request.Timeout = 3000;
 			}
 			catch (Exception ex)
 			{
-				// If Create throws, WebRequest stays null and the next block fails on GetResponse,
+				// If Create throws, request stays null and the next block fails on GetResponse,
 				// so the method still returns false.
 				Log.Error(ex, "", "", false);
 			}
 			try
 			{
-				WebResponse = WebRequest.GetResponse();
+				response = request.GetResponse();
 				// The response is closed straight away because only reachability matters, and an
 				// open response would hold the connection.
-				WebResponse.Close();
-				WebRequest = null;
+				response.Close();
+				request = null;
 				return true;
 			}
 			catch
@@ -79,7 +79,7 @@ namespace CyviTia.AddinUtils
 				if (WebVersionIsNewer(versionCurrentlyOnWeb, Info.ProductVersion.ToString()))
 				{
 					//ShowExplanation 
-					bUserChoosestoview = UsersReposeHavingBeenShownExplanation(versionCurrentlyOnWeb);
+					bUserChoosestoview = UsersResponseHavingBeenShownExplanation(versionCurrentlyOnWeb);
 				}
 
 				//Save down the version from the web - happens whether or not local version is superceded
@@ -105,8 +105,8 @@ namespace CyviTia.AddinUtils
 		}
 		#endregion WebVersionIsNewer ...
 
-		#region UsersReposeHavingBeenShownExplanation ...
-		private static bool UsersReposeHavingBeenShownExplanation(string currentWebVersion)
+		#region UsersResponseHavingBeenShownExplanation ...
+		private static bool UsersResponseHavingBeenShownExplanation(string currentWebVersion)
 		{
 			bool bUserChoosestoview = false;
 			// Admins and non-admins get different wording because only an admin can install the
@@ -129,7 +129,7 @@ namespace CyviTia.AddinUtils
 
 			return bUserChoosestoview;
 		}
-		#endregion UsersReposeHavingBeenShownExplanation ...
+		#endregion UsersResponseHavingBeenShownExplanation ...
 
 		#region MessageForAdminUser() MessageForNonAdminUser() ...
 		private static string MessageForAdminUser(string currentWebVersion)

@@ -14,7 +14,7 @@ namespace CyviTia.AddinUtils
         static IDictionary<string, string> dayNames;
         static List<string> amORpm;
 
-        public enum Lanuages
+        public enum Languages
         {
             NotKnown,
             English,
@@ -23,7 +23,7 @@ namespace CyviTia.AddinUtils
             Spanish
         }
 
-        public static Lanuages EmailLanguages = Lanuages.NotKnown;
+        public static Languages EmailLanguages = Languages.NotKnown;
 
         /// <summary>
         /// Must run before any other DateUtils call, since the lookups use these tables and throw

@@ -83,10 +83,10 @@ namespace CyviTia.AddinUtils
         {
             // Copying first and moving the copy leaves the original in the inbox; the duplicate
             // ends up in the target folder.
-            MailItem originalMailItem = olMail.Copy();
-            object movedMailItem = originalMailItem.Move(destinationFolder);
+            MailItem copiedMailItem = olMail.Copy();
+            object movedMailItem = copiedMailItem.Move(destinationFolder);
             if (System.Runtime.InteropServices.Marshal.IsComObject(movedMailItem)) System.Runtime.InteropServices.Marshal.ReleaseComObject(movedMailItem);
-            if (System.Runtime.InteropServices.Marshal.IsComObject(originalMailItem)) System.Runtime.InteropServices.Marshal.ReleaseComObject(originalMailItem);
+            if (System.Runtime.InteropServices.Marshal.IsComObject(copiedMailItem)) System.Runtime.InteropServices.Marshal.ReleaseComObject(copiedMailItem);
         }
 
         public static void ExplorerSearch(string searchCriteria)
@@ -114,18 +114,18 @@ namespace CyviTia.AddinUtils
         /// </summary>
         static MAPIFolder PfTTempFolder(MAPIFolder folder)
         {
-            foreach (MAPIFolder folder1 in folder.Folders)
+            foreach (MAPIFolder subfolder in folder.Folders)
             {
-                if (folder1.Name == EmailFinder.tempFolderName)
+                if (subfolder.Name == EmailFinder.tempFolderName)
                 {
-                    return folder1;
+                    return subfolder;
                 }
             }
-            MAPIFolder mAPIFolder = folder.Folders.Add(EmailFinder.tempFolderName, System.Type.Missing);
+            MAPIFolder newFolder = folder.Folders.Add(EmailFinder.tempFolderName, System.Type.Missing);
             // Shows the total count so the number of gathered messages is visible even after they
             // are read.
-            mAPIFolder.ShowItemCount = OlShowItemCount.olShowTotalItemCount;
-            return mAPIFolder;
+            newFolder.ShowItemCount = OlShowItemCount.olShowTotalItemCount;
+            return newFolder;
         }
     }
 }

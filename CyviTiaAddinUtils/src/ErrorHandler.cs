@@ -52,7 +52,7 @@ namespace CyviTia.AddinUtils
         /// if an error occurs the developers get the most complete information possible.
         /// </summary>
         /// <param name="outlookApp"></param>
-        internal static void Initit(Outlook._Application outlookApp)
+        internal static void Init(Outlook._Application outlookApp)
         {
             // SendErrorMessage creates the report email from this application object, so a report
             // can only be sent after it is set.
@@ -133,10 +133,10 @@ namespace CyviTia.AddinUtils
             // offers to email the developers.
             if (ErrorRequiresNotificationToCyviTia(ex))
             {
-                if (UserShownErrorMeesageAndConfirmsSendingDetails(ex, context))
+                if (UserShownErrorMessageAndConfirmsSendingDetails(ex, context))
                 {
                     // The last argument changes from true to false depending on whether the user
-                    // saw the error. This method does not show what Log.Error does with it.
+                    // saw the error; Log.Error uses it to mark the report as displayed or only logged.
                     Log.Error(ex, context, parameters, true);
                     SendErrorMessage(ex, context, parameters);
                 }
@@ -419,7 +419,7 @@ namespace CyviTia.AddinUtils
             // distinct.
             if (signature.Length > 254)
             {
-                // Trim errAbbcode to 255 characters.   
+                // Trim the signature to 255 characters.   
                 string endPortion = string.Format(@"(v.{0})", Info.ProductVersion);
                 string beginningPortion = string.Format(@"Error in {0} at {1} : {2}.{3} {4} {5} ", new object[] 
                 { Info.ProductName, siteName, ex.GetType().Namespace, ex.GetType().Name, innermostErrorMessage, @"" });
@@ -528,7 +528,7 @@ namespace CyviTia.AddinUtils
         /// Shows the message, target site and context, and returns true only if the user clicks
         /// Yes.
         /// </summary>
-        static bool UserShownErrorMeesageAndConfirmsSendingDetails(Exception ex, string context)
+        static bool UserShownErrorMessageAndConfirmsSendingDetails(Exception ex, string context)
         {
             StringBuilder sb = new StringBuilder();
             sb.AppendLine(ex.Message);
@@ -757,12 +757,12 @@ namespace CyviTia.AddinUtils
                     // Change to System.Uri, which converts slashes correctly
                     try
                     {
-                        System.Uri path2;
-                        if (Uri.TryCreate(Assembly.GetExecutingAssembly().CodeBase, UriKind.RelativeOrAbsolute, out path2))
+                        System.Uri codeBaseUri;
+                        if (Uri.TryCreate(Assembly.GetExecutingAssembly().CodeBase, UriKind.RelativeOrAbsolute, out codeBaseUri))
                         {
                             // LocalPath turns the file URI into a Windows path, so the directory
                             // part can be extracted.
-                            path = Path.Combine(Path.GetDirectoryName(path2.LocalPath), dllName);
+                            path = Path.Combine(Path.GetDirectoryName(codeBaseUri.LocalPath), dllName);
                             Log.Record("Shadow copy: " + path);
                             if (System.IO.File.Exists(path))
                                 return path;
@@ -776,13 +776,13 @@ namespace CyviTia.AddinUtils
 
                 try
                 {
-                    System.Uri path2;
+                    System.Uri codeBaseUri;
                     // GetCallingAssembly reports whatever called this method, so the result
                     // depends on which caller is running.
-                    if (Uri.TryCreate(Assembly.GetCallingAssembly().CodeBase, UriKind.RelativeOrAbsolute, out path2))
+                    if (Uri.TryCreate(Assembly.GetCallingAssembly().CodeBase, UriKind.RelativeOrAbsolute, out codeBaseUri))
                     {
                         // COM assembly is in same directory as host application, so now return dllName assuming this directory also
-                        path = Path.Combine(Path.GetDirectoryName(path2.LocalPath), dllName);
+                        path = Path.Combine(Path.GetDirectoryName(codeBaseUri.LocalPath), dllName);
                         Log.Record("GAC: " + path);
                         if (System.IO.File.Exists(path))
                             return path;

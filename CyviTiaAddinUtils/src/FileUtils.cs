@@ -30,15 +30,15 @@ namespace CyviTia.AddinUtils
         /// <summary>
         /// Saves as a Unicode file, necessary for supporting international users.
         /// </summary>
-        /// <param name="name"></param>
+        /// <param name="path"></param>
         /// <param name="text"></param>
-        public static void SaveTextFile(string name, string text)
+        public static void SaveTextFile(string path, string text)
         {
             try
             {
                 // FileMode.Create truncates the file, so the seek to the end lands at position 0
                 // and the file is overwritten, not appended to.
-                using FileStream fstream = new FileStream(name, FileMode.Create, FileAccess.Write) ;
+                using FileStream fstream = new FileStream(path, FileMode.Create, FileAccess.Write) ;
                 // A StreamWriter with no encoding argument writes UTF-8 without a byte order mark.
                 using StreamWriter sw = new StreamWriter(fstream);
                 sw.BaseStream.Seek(0, SeekOrigin.End);

@@ -13,20 +13,20 @@ namespace CyviTia.AddinUtils
         }
 
         /// <summary>
-        /// Uses RegManger
+        /// Uses RegManager
         /// </summary>
         /// <param name="frm"></param>
         public static void LoadSavedSizeAndPosition(Form frm)
         {
             // Each value is read separately. A missing height or width leaves the form's own size
             // unchanged.
-            string prop = RegManager.Read(RegManager.RegKeyFormHeight);
-            if (!string.IsNullOrEmpty(prop))
-                frm.Height = System.Convert.ToInt32(prop);
-            string prop1 = RegManager.Read(RegManager.RegKeyFormLeft);
-            if (!string.IsNullOrEmpty(prop1))
+            string savedHeight = RegManager.Read(RegManager.RegKeyFormHeight);
+            if (!string.IsNullOrEmpty(savedHeight))
+                frm.Height = System.Convert.ToInt32(savedHeight);
+            string savedLeft = RegManager.Read(RegManager.RegKeyFormLeft);
+            if (!string.IsNullOrEmpty(savedLeft))
             {
-                int left = System.Convert.ToInt32(prop1);
+                int left = System.Convert.ToInt32(savedLeft);
                 // Negative coordinates, such as those left by a window on a monitor to the left,
                 // are pulled back to 0 so the form starts on screen. A missing value also gives 0.
                 if (left > -1)
@@ -38,10 +38,10 @@ namespace CyviTia.AddinUtils
             {
                 frm.Left = 0;
             }
-            string prop2 = RegManager.Read(RegManager.RegKeyFormTop);
-            if (!string.IsNullOrEmpty(prop2))
+            string savedTop = RegManager.Read(RegManager.RegKeyFormTop);
+            if (!string.IsNullOrEmpty(savedTop))
             {
-                int top = System.Convert.ToInt32(prop2);
+                int top = System.Convert.ToInt32(savedTop);
                 if (top > -1)
                     frm.Top = top;
                 else
@@ -51,28 +51,28 @@ namespace CyviTia.AddinUtils
             {
                 frm.Top = 0;
             }
-            string prop3 = RegManager.Read(RegManager.RegKeyFormWidth);
-            if (!string.IsNullOrEmpty(prop3))
-                frm.Width = System.Convert.ToInt32(prop3);
-            string prop4 = RegManager.Read(RegManager.RegKeyFormWindowState);
+            string savedWidth = RegManager.Read(RegManager.RegKeyFormWidth);
+            if (!string.IsNullOrEmpty(savedWidth))
+                frm.Width = System.Convert.ToInt32(savedWidth);
+            string savedWindowState = RegManager.Read(RegManager.RegKeyFormWindowState);
             // A value not matching any state name, including a missing one, leaves WindowState as
             // it was.
-            if (prop4 == "Normal")
+            if (savedWindowState == "Normal")
             {
                 frm.WindowState = FormWindowState.Normal;
             }
-            else if (prop4 == "Minimized")
+            else if (savedWindowState == "Minimized")
             {
                 frm.WindowState = FormWindowState.Minimized;
             }
-            else if (prop4 == FormWindowState.Maximized.ToString())
+            else if (savedWindowState == FormWindowState.Maximized.ToString())
             {
                 frm.WindowState = FormWindowState.Maximized;
             }
         }
 
         /// <summary>
-        /// Saves from and left using RegManagerrr.
+        /// Saves the form's size and position using RegManager.
         /// </summary>
         /// <param name="frm"></param>
         public static void SaveSizeAndPosition(Form frm)

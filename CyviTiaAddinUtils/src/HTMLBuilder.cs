@@ -12,8 +12,8 @@ namespace CyviTia.AddinUtils
 
     public static class HTMLBuilder
     {
-        private static string strTahmoStyleFontSize10SpanStart = @"<span lang=EN-US style='text-align: left;font-size:10.0pt;font-family:" + Strings.Chr(34) + @"Tahoma" + Strings.Chr(34) + @"," + Strings.Chr(34) + @"sans-serif" + Strings.Chr(34) + @"'>";
-        private static string strTahmoStyleFontSize8SpanStart = @"<span lang=EN-US style='font-size:8.0pt;font-family:" + Strings.Chr(34) + @"Tahoma" + Strings.Chr(34) + @"," + Strings.Chr(34) + @"sans-serif" + Strings.Chr(34) + @"'>";
+        private static string strTahomaStyleFontSize10SpanStart = @"<span lang=EN-US style='text-align: left;font-size:10.0pt;font-family:" + Strings.Chr(34) + @"Tahoma" + Strings.Chr(34) + @"," + Strings.Chr(34) + @"sans-serif" + Strings.Chr(34) + @"'>";
+        private static string strTahomaStyleFontSize8SpanStart = @"<span lang=EN-US style='font-size:8.0pt;font-family:" + Strings.Chr(34) + @"Tahoma" + Strings.Chr(34) + @"," + Strings.Chr(34) + @"sans-serif" + Strings.Chr(34) + @"'>";
 
         private static string strSpanEnd = @"</span>";
 
@@ -62,7 +62,7 @@ namespace CyviTia.AddinUtils
 
         private static StringBuilder sb;
 
-        public static List<string> messageNames;
+        public static List<string> messageNumbers;
 
         public static string HTMLCustomisedDoc()
         {
@@ -119,7 +119,7 @@ namespace CyviTia.AddinUtils
             {
                 // The list is replaced on every call, so it only ever holds the numbers of the
                 // current report, in sorted view order.
-                messageNames = new List<string>();
+                messageNumbers = new List<string>();
 
                 string messageNumberAsString = string.Empty;
                 int messageNumber = 0;
@@ -152,7 +152,7 @@ namespace CyviTia.AddinUtils
                                 // caught here.
                                 messageNumber = Convert.ToInt32(messageNumberAsString);
 
-                                messageNames.Add(messageNumberAsString);
+                                messageNumbers.Add(messageNumberAsString);
 
                                 // INSERT PAGE HEADER HERE FIRST - for each page, except the cover page
 
@@ -263,7 +263,7 @@ namespace CyviTia.AddinUtils
             string strPageHeaderStyle = PageHeaderStyleWithPageBreakBeforeIfRequired(messageNumber);
 
             // This is the string that does changes it to the sender + date which is what we wanted!
-            strBookMark = CCSId(strSubjectForThisPageHeader);
+            strBookMark = CssId(strSubjectForThisPageHeader);
 
             StringBuilder sbCurrentDoc = new StringBuilder();
 
@@ -478,7 +478,7 @@ namespace CyviTia.AddinUtils
                 // HTML bodies get bold labels. The plain branch writes none. Both close their span.
                 if (oMail.BodyFormat == OlBodyFormat.olFormatHTML)
                 {
-                    hdrBuilder.AppendLine(strTahmoStyleFontSize10SpanStart);
+                    hdrBuilder.AppendLine(strTahomaStyleFontSize10SpanStart);
                     hdrBuilder.AppendLine(string.Format("<B>From:</B> {0}<BR/>", strSender));
                     hdrBuilder.AppendLine(string.Format("<B>Sent:</B> {0}<BR/>", sentOn));
                     hdrBuilder.AppendLine(string.Format("<B>To:</B> {0}<BR/>", to));                    
@@ -507,7 +507,7 @@ namespace CyviTia.AddinUtils
                 }
                 else
                 {
-                    hdrBuilder.AppendLine(strTahmoStyleFontSize10SpanStart);
+                    hdrBuilder.AppendLine(strTahomaStyleFontSize10SpanStart);
                     hdrBuilder.AppendLine(string.Format("From: {0}<BR/>", strSender));
                     hdrBuilder.AppendLine(string.Format("Sent: {0}<BR/>", sentOn));
                     hdrBuilder.AppendLine(string.Format("To: {0}<BR/>", to));                    
@@ -562,7 +562,7 @@ namespace CyviTia.AddinUtils
             sb.Append(htmlHeadDefault);
 
             sb.Append(@"<BODY>");
-            sb.AppendLine(strTahmoStyleFontSize10SpanStart);
+            sb.AppendLine(strTahomaStyleFontSize10SpanStart);
 
             if (PfTOptions.ShowCompanyName)
             {
@@ -700,7 +700,7 @@ namespace CyviTia.AddinUtils
         private static void AddTableRowForMessage(StringBuilder sb, int messageNumber, DataRowView drvMessage)
         {
             // This name will not be identical unless we do certain things
-            string hyperlinkName = CCSId(SenderAndDateAsBookmarkText(drvMessage["From"].ToString(), (DateTime)drvMessage["SentOn"]));
+            string hyperlinkName = CssId(SenderAndDateAsBookmarkText(drvMessage["From"].ToString(), (DateTime)drvMessage["SentOn"]));
 
             // This name will not be identical unless we do certain other things
             string bookMarkName = BookmarkName(false, string.Empty, (DateTime)drvMessage["SentOn"],
@@ -730,7 +730,7 @@ namespace CyviTia.AddinUtils
 
             // Remove all the prefixing to make this work with the id properly
 
-            string hyperlinkName = CCSId(@"Attachment:_" + drvMessage["Subject"].ToString());
+            string hyperlinkName = CssId(@"Attachment:_" + drvMessage["Subject"].ToString());
 
             sb.Append(@"<tr><td>");
             sb.Append(@"</td><td>");
@@ -811,15 +811,15 @@ namespace CyviTia.AddinUtils
         private static string SenderAndDateAsBookmarkText(string sender, DateTime dtSentOn)
         {
             // Start with the real user name and date
-            string url = SenderAndDateForBookmark(sender, dtSentOn);
+            string bookmarkText = SenderAndDateForBookmark(sender, dtSentOn);
 
             // WordUtils cleans the text so it can serve as both the anchor name and the href
             // target.
-            url = WordUtils.ValidatedBookmarkName(url);
-            return url;
+            bookmarkText = WordUtils.ValidatedBookmarkName(bookmarkText);
+            return bookmarkText;
         }
 
-        private static string CCSId(string name)
+        private static string CssId(string name)
         {
             string cssName = ValidatedCssIdentifier(name);
 

@@ -25,11 +25,11 @@ namespace CyviTia.AddinUtils
                 clean = dirtyHTML;
             }
 
-            string emptyEnv = "class=\"Apple-interchange-newline\"";
+            string appleInterchangeNewlineClass = "class=\"Apple-interchange-newline\"";
 
-            if (clean.Contains(emptyEnv))
+            if (clean.Contains(appleInterchangeNewlineClass))
             {
-                clean = clean.Replace(emptyEnv, "");
+                clean = clean.Replace(appleInterchangeNewlineClass, "");
             }
 
             // The numeric non-breaking space becomes the named entity.
@@ -80,11 +80,11 @@ namespace CyviTia.AddinUtils
                 // An opening tag left unclosed runs to the end of the text.
                 if (endIndex < 0) endIndex = html.Length - 1;
 
-                string temp = html.Substring(startIndex, endIndex - startIndex + 1);
+                string openingDivTag = html.Substring(startIndex, endIndex - startIndex + 1);
 
                 // Replace removes every identical copy of this opening tag at once. All closing
                 // "</DIV" and "</div" tags go in the same pass.
-                html = html.Replace(temp, "");
+                html = html.Replace(openingDivTag, "");
                 html = html.Replace("</DIV", "<");
                 html = html.Replace("</div", "<");
             }

@@ -73,7 +73,7 @@ namespace CyviTia.AddinUtils
 
         public static List<string> MessageBodies(string htmlMessage, SplitMethod splitMethodPassedIn)
         {
-            ClearVairables();
+            ClearVariables();
             selectedSplitMethod = splitMethodPassedIn;
             AssembleHTMLBlocksAsStrings(htmlMessage, false);
             BuildListOfHtmlMessages(true, false);
@@ -133,7 +133,7 @@ namespace CyviTia.AddinUtils
 
 
 
-        static void ClearVairables()
+        static void ClearVariables()
         {
             blnMessageStartFound = false;
             if (elements != null) Array.Clear(elements, 0, elements.Length);
@@ -536,7 +536,7 @@ namespace CyviTia.AddinUtils
             string fileName = GetFileNameFromElement(element.Trim());
             if (!string.IsNullOrEmpty(fileName))
             {
-                return LinkToSavedImaged(element, fileName);
+                return LinkToSavedImage(element, fileName);
             }
             else
             {
@@ -593,7 +593,7 @@ namespace CyviTia.AddinUtils
             if (element.Contains(attributeName))
             {
                 var attribute = element.Substring(element.IndexOf(attributeName));
-                var filenameWithQuotes = StringExtensions.TextWithinFirstSetOfBrackets(attribute);
+                var filenameWithQuotes = StringExtensions.TextWithinFirstSetOfQuotes(attribute);
 
                 if (filenameWithQuotes.Contains("cid"))
                 {
@@ -615,7 +615,7 @@ namespace CyviTia.AddinUtils
         }
 
 
-        private static string GetFileNameFromElementAndDownloadIfNecessay(string element)
+        private static string GetFileNameFromElementAndDownloadIfNecessary(string element)
         {
             string fileName = string.Empty;
             if (element.ToLower().Contains("http"))
@@ -649,7 +649,7 @@ namespace CyviTia.AddinUtils
 
             if (string.IsNullOrEmpty(fileName))
             {
-                var fileNameWithQuotes = StringExtensions.TextWithinFirstSetOfBrackets(element);
+                var fileNameWithQuotes = StringExtensions.TextWithinFirstSetOfQuotes(element);
                 if (fileNameWithQuotes.Contains("_files/"))
                 {
                     fileName = fileNameWithQuotes.Substring(fileNameWithQuotes.IndexOf("_files/") + 7);
@@ -670,23 +670,23 @@ namespace CyviTia.AddinUtils
 
         public static string GetFilenameAndDownloadRemoteImageFile(string element)
         {
+            string url = string.Empty;
             string fileName = string.Empty;
-            string fileNameTemp = string.Empty;
 
             try
             {
-                fileName = GetUrlFromElement(element);
-                fileNameTemp = GetFileNameFromURL(fileName);
-                fileNameTemp = Path.GetFileName(fileNameTemp);
+                url = GetUrlFromElement(element);
+                fileName = GetFileNameFromURL(url);
+                fileName = Path.GetFileName(fileName);
 
-                if (string.IsNullOrEmpty(fileNameTemp) || fileNameTemp == "." || fileNameTemp == "..")
+                if (string.IsNullOrEmpty(fileName) || fileName == "." || fileName == "..")
                 {
                     return string.Empty;
                 }
 
-                string savePath = TempFolderSavePath(fileNameTemp);
+                string savePath = TempFolderSavePath(fileName);
 
-                if (DownloadRemoteImageFile(fileName, savePath))
+                if (DownloadRemoteImageFile(url, savePath))
                 {
                     Log.Record("Image downloaded at " + savePath);
                     return savePath;
@@ -695,8 +695,8 @@ namespace CyviTia.AddinUtils
             }
             catch (Exception ex)
             {
-                Log.Error(ex, "", "url: " + fileName + Environment.NewLine +
-                                                        "fileNameTemp: " + fileNameTemp);
+                Log.Error(ex, "", "url: " + url + Environment.NewLine +
+                                                        "fileNameTemp: " + fileName);
                 return string.Empty;
             }
         }
@@ -707,11 +707,11 @@ namespace CyviTia.AddinUtils
             string path = string.Empty;
             try
             {
-                var ff = string.Format("{0}\\{1}",
+                var pngPath = string.Format("{0}\\{1}",
                                 Mail.FilesFolderPath(),
                                 fileName + ".png");
 
-                if (File.Exists(ff))
+                if (File.Exists(pngPath))
                 {
                     fileName += ".png";
                 }
@@ -868,8 +868,8 @@ namespace CyviTia.AddinUtils
         }
 
 
-        #region LinkToSavedImaged
-        private static string LinkToSavedImaged(string element, string path)
+        #region LinkToSavedImage
+        private static string LinkToSavedImage(string element, string path)
         {
             try
             {
@@ -888,7 +888,7 @@ namespace CyviTia.AddinUtils
                     finalSrcPart = element.Substring(element.IndexOf("src="));
 
                     
-                    filenameWithQuotes = finalSrcPart.TextWithinFirstSetOfBrackets();
+                    filenameWithQuotes = finalSrcPart.TextWithinFirstSetOfQuotes();
 
                     if (endLeft.Contains("="))   // ie it's a path which contains an equals sign.
                     {
@@ -900,7 +900,7 @@ namespace CyviTia.AddinUtils
                         path = Mail.FilesFolderPath() + "\\" + path;
                     }
 
-                    path = UNCFilePath(path);
+                    path = FileUrlFromPath(path);
                     newElement = string.Format("{0}'{1}' {2}",
                                 startLeft,
                                 path,
@@ -942,7 +942,7 @@ namespace CyviTia.AddinUtils
         /// </summary>
         /// <param name="path">The local path of the file.</param>
         /// <returns></returns>
-        private static string UNCFilePath(string path)
+        private static string FileUrlFromPath(string path)
         {
             path = path.Replace("/", "\\");
             path = path.Replace(" ", "%20");
@@ -960,7 +960,7 @@ namespace CyviTia.AddinUtils
             }
             return sb.ToString();
         }
-        #endregion LinkToSavedImaged
+        #endregion LinkToSavedImage
 
 
         /// <summary>
@@ -1019,13 +1019,13 @@ namespace CyviTia.AddinUtils
         private static string ImageNameWithinAlt(string element)
         {
             int i = element.IndexOf("alt=");
-            string decodedHTML = element.Substring(i + 5);
-            int j = decodedHTML.IndexOf('"');   // so that image name within quotes following alt only is picked up, inclusion of rest of string was causing problems.
-            decodedHTML = decodedHTML.Substring(0, j);
+            string altText = element.Substring(i + 5);
+            int j = altText.IndexOf('"');   // so that image name within quotes following alt only is picked up, inclusion of rest of string was causing problems.
+            altText = altText.Substring(0, j);
 
-            if (decodedHTML.IsImageFileName())
+            if (altText.IsImageFileName())
             {
-                return decodedHTML;
+                return altText;
             }
 
             else
@@ -1052,7 +1052,7 @@ namespace CyviTia.AddinUtils
             }
             else // local image
             {
-                fileName = GetFileNameFromElementAndDownloadIfNecessay(element);
+                fileName = GetFileNameFromElementAndDownloadIfNecessary(element);
                 if (!string.IsNullOrEmpty(fileName))
                 {
                     if (fileName.Contains("."))

@@ -82,7 +82,7 @@ namespace CyviTia.AddinUtils
             Info.GetOutlookInfo();
             Info.appDataFolderPath = Info.GetWindowsAppDataFolder();
             Info.logFolderPath = GetLogFolder();
-            Info.environmentSummary = Info.GetEnvironemtSummary();
+            Info.environmentSummary = Info.GetEnvironmentSummary();
         }
 
         #region Windows info properties
@@ -125,8 +125,8 @@ namespace CyviTia.AddinUtils
             try
             {
                 string keyPath =  @"Hardware\Description\System\CentralProcessor\0";
-                string firstKey = Registry.LocalMachine.OpenSubKey(keyPath).GetValue("Identifier").ToString();
-                if (firstKey.Contains("x86"))
+                string cpuIdentifier = Registry.LocalMachine.OpenSubKey(keyPath).GetValue("Identifier").ToString();
+                if (cpuIdentifier.Contains("x86"))
                 {
                     return "(32 bit)";
                 }
@@ -594,7 +594,7 @@ namespace CyviTia.AddinUtils
         /// "/o=Org/ou=X/cn=Recipients/cn=jsmith" gives "jsmith". Without either character, IndexOf
         /// returns -1 and the whole segment is returned.
         /// </summary>
-        internal static string GetSMPTAddressName(string exchangeAddress)
+        internal static string GetSMTPAddressName(string exchangeAddress)
         {
             string[] delimited = exchangeAddress.Split('/');
             string name = delimited[delimited.GetUpperBound(0)];
@@ -1046,7 +1046,7 @@ namespace CyviTia.AddinUtils
             set { environmentSummary = value; }
         }
 
-        private static string GetEnvironemtSummary()
+        private static string GetEnvironmentSummary()
         {
             StringBuilder sb = new StringBuilder();
             sb.AppendLine("*** Basic details ***");

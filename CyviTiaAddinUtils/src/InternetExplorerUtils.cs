@@ -43,10 +43,10 @@ namespace CyviTia.AddinUtils
                 }
 
                 registryKeySoftware = Registry.CurrentUser.OpenSubKey("Software", true);
-                RegistryKey regKeyItm = registryKeySoftware.CreateSubKey("Microsoft");
-                if ((regKeyItm != null))
+                RegistryKey regKeyMicrosoft = registryKeySoftware.CreateSubKey("Microsoft");
+                if ((regKeyMicrosoft != null))
                 {
-                    RegistryKey regKeyInternetExplorer = regKeyItm.CreateSubKey("Internet Explorer");
+                    RegistryKey regKeyInternetExplorer = regKeyMicrosoft.CreateSubKey("Internet Explorer");
                     RegistryKey regKeyIExplorerPageSetup = regKeyInternetExplorer.CreateSubKey("PageSetup", RegistryKeyPermissionCheck.ReadWriteSubTree);
 
                     if ((regKeyIExplorerPageSetup != null))
@@ -88,7 +88,7 @@ namespace CyviTia.AddinUtils
                         regKeyIExplorerPageSetup.Close();
                     }
                     regKeyInternetExplorer.Close();
-                    regKeyItm.Close();
+                    regKeyMicrosoft.Close();
                 }
             }
             catch (Exception ex)
@@ -110,10 +110,10 @@ namespace CyviTia.AddinUtils
 
             try
             {
-                RegistryKey regKeyItm = regKeySoftware.CreateSubKey("Microsoft");
-                if ((regKeyItm != null))
+                RegistryKey regKeyMicrosoft = regKeySoftware.CreateSubKey("Microsoft");
+                if ((regKeyMicrosoft != null))
                 {
-                    RegistryKey regKeyInternetExplorer = regKeyItm.CreateSubKey("Internet Explorer");
+                    RegistryKey regKeyInternetExplorer = regKeyMicrosoft.CreateSubKey("Internet Explorer");
                     if ((regKeyInternetExplorer != null))
                     {
                         RegistryKey regKeyIExplorerPageSetup = regKeyInternetExplorer.CreateSubKey("PageSetup", RegistryKeyPermissionCheck.ReadWriteSubTree);
@@ -148,7 +148,7 @@ namespace CyviTia.AddinUtils
                         }
                         regKeyInternetExplorer.Close();
                     }
-                    regKeyItm.Close();
+                    regKeyMicrosoft.Close();
                 }
                 regKeySoftware.Close();
             }
@@ -162,10 +162,10 @@ namespace CyviTia.AddinUtils
             RegistryKey regKeySoftware = Registry.CurrentUser.OpenSubKey("Software", true);
             try
             {
-                RegistryKey regKeyItm = regKeySoftware.CreateSubKey("Microsoft");
-                if ((regKeyItm != null))
+                RegistryKey regKeyMicrosoft = regKeySoftware.CreateSubKey("Microsoft");
+                if ((regKeyMicrosoft != null))
                 {
-                    RegistryKey regKeyInternetExplorer = regKeyItm.CreateSubKey("Internet Explorer");
+                    RegistryKey regKeyInternetExplorer = regKeyMicrosoft.CreateSubKey("Internet Explorer");
                     if ((regKeyInternetExplorer != null))
                     {
                         RegistryKey regKeyIExplorerPageSetup = regKeyInternetExplorer.CreateSubKey("PageSetup", RegistryKeyPermissionCheck.ReadWriteSubTree);
@@ -186,7 +186,7 @@ namespace CyviTia.AddinUtils
                         }
                         regKeyInternetExplorer.Close();
                     }
-                    regKeyItm.Close();
+                    regKeyMicrosoft.Close();
                 }
                 regKeySoftware.Close();
             }
@@ -199,7 +199,7 @@ namespace CyviTia.AddinUtils
         public static void SetInternetExplorerMarginsIfNecessary()
         {
             RegistryKey regKeySoftware;
-            RegistryKey regKeyItm;
+            RegistryKey regKeyMicrosoft;
             RegistryKey regKeyInternetExplorer;
             RegistryKey regKeyIExplorerPageSetup;
             // Full path form used by RegManager.Read and Registry.SetValue, which open the key
@@ -211,10 +211,10 @@ namespace CyviTia.AddinUtils
                 {
                     // if the bottom margin does not exist, create all margins with defaults
                     regKeySoftware = Registry.CurrentUser.OpenSubKey("Software", true);
-                    regKeyItm = regKeySoftware.CreateSubKey("Microsoft");
-                    if ((regKeyItm != null))
+                    regKeyMicrosoft = regKeySoftware.CreateSubKey("Microsoft");
+                    if ((regKeyMicrosoft != null))
                     {
-                        regKeyInternetExplorer = regKeyItm.CreateSubKey("Internet Explorer");
+                        regKeyInternetExplorer = regKeyMicrosoft.CreateSubKey("Internet Explorer");
                         if ((regKeyInternetExplorer != null))
                         {
                             regKeyIExplorerPageSetup = regKeyInternetExplorer.CreateSubKey("PageSetup", RegistryKeyPermissionCheck.ReadWriteSubTree);
@@ -235,7 +235,7 @@ namespace CyviTia.AddinUtils
                             }
                             regKeyInternetExplorer.Close();
                         }
-                        regKeyItm.Close();
+                        regKeyMicrosoft.Close();
                     }
                     regKeySoftware.Close();
                 }

@@ -71,7 +71,7 @@ namespace CyviTia.AddinUtils
 
         private static void DeletePreviousLog()
         {
-            filePath = GetfilePath();
+            filePath = GetFilePath();
             if (File.Exists(filePath))
             {
                 File.Delete(filePath);
@@ -81,7 +81,7 @@ namespace CyviTia.AddinUtils
         /// <summary>
         /// Also sets the fileName field as a side effect, so FileName is empty until this has run.
         /// </summary>
-        private static string GetfilePath()
+        private static string GetFilePath()
         {
             if (string.IsNullOrEmpty(Info.ProductName))
             {
@@ -145,7 +145,7 @@ namespace CyviTia.AddinUtils
         /// <summary>
         /// Exposes the unflushed buffer only, not what is already in the file.
         /// </summary>
-        public static string ToString
+        public static string BufferedText
         {
             get
             {
@@ -361,7 +361,7 @@ namespace CyviTia.AddinUtils
                 if (sb.Length > 0)
                 {
 
-                    filePath = GetfilePath();
+                    filePath = GetFilePath();
                     File.AppendAllText(filePath, sb.ToString());
                     sb.Length = 0;
                 }
@@ -376,7 +376,7 @@ namespace CyviTia.AddinUtils
         {
             try
             {
-                filePath = GetfilePath();
+                filePath = GetFilePath();
                 File.Delete(filePath);
             }
             catch (Exception ex)

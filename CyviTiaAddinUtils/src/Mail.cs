@@ -14,7 +14,7 @@ namespace CyviTia.AddinUtils
 {
     static public class Mail
     {
-        internal static string strTahmoStyleStart = "<span lang=EN-US style='font-size:10.0pt;" + @"font-family:" + Strings.Chr(34).ToString() + "Tahoma" + Strings.Chr(34).ToString() + "," + Strings.Chr(34).ToString() + "sans-serif" + Strings.Chr(34).ToString() + "'>";
+        internal static string strTahomaStyleStart = "<span lang=EN-US style='font-size:10.0pt;" + @"font-family:" + Strings.Chr(34).ToString() + "Tahoma" + Strings.Chr(34).ToString() + "," + Strings.Chr(34).ToString() + "sans-serif" + Strings.Chr(34).ToString() + "'>";
         private static string strTahomaStyleEnd = "</span>";
 
         private static string tempFolderId = string.Empty;
@@ -426,7 +426,7 @@ namespace CyviTia.AddinUtils
         /// become "vbCrLf/". The marker text "vbCrLf" stands in for a line break until PlainText
         /// swaps it for CRLF at the end, so it survives the later cut at the next '&lt;'.
         /// </summary>
-        static private void ReplaceHtmlBreaksOrDivEndsWithVbCrLfrLf(ref bool blnLineEnds, ref string strLine)
+        static private void ReplaceHtmlBreaksOrDivEndsWithVbCrLf(ref bool blnLineEnds, ref string strLine)
         {
             string strReplaced = null;
 
@@ -523,7 +523,7 @@ namespace CyviTia.AddinUtils
             strHTML = TidyBody(strHTML, IsHtml);
             string[] lstHTML = strHTML.Split('>');
             bool blnLineEnds = false;
-            StringBuilder strNewHTML = new StringBuilder();
+            StringBuilder sbPlainText = new StringBuilder();
             string strLine = null;
 
             for (int i = 0, loopTo = lstHTML.Length - 1; i <= loopTo; i++)
@@ -532,7 +532,7 @@ namespace CyviTia.AddinUtils
 
                 if (strLine.Trim().StartsWith("<"))
                 {
-                    StartNewLineOrRowIfNecessary(strNewHTML, strLine);
+                    StartNewLineOrRowIfNecessary(sbPlainText, strLine);
                 }
                 else
                 {
@@ -546,10 +546,10 @@ namespace CyviTia.AddinUtils
                         // The order matters. Breaks become markers first, then everything from the
                         // next '<' is cut, and only after that are entities decoded, so a decoded
                         // '<' is never taken for the start of a tag.
-                        ReplaceHtmlBreaksOrDivEndsWithVbCrLfrLf(ref blnLineEnds, ref strLine);
+                        ReplaceHtmlBreaksOrDivEndsWithVbCrLf(ref blnLineEnds, ref strLine);
                         RemoveClosingTag(ref strLine);
                         RemoveNonbreakingSpaces(ref strLine);
-                        ReplaceGreaterThanAndLessThanCodesWithAngleBrakets(ref strLine);
+                        ReplaceGreaterThanAndLessThanCodesWithAngleBrackets(ref strLine);
 
                         // Otherwise, ignore all the other lines that contain no text
                         string strClassNone = "class=\"\"";
@@ -567,16 +567,16 @@ namespace CyviTia.AddinUtils
                             {
                                 strLine = strLine + " ";
                             }
-                            strNewHTML.Append(strLine);
+                            sbPlainText.Append(strLine);
                         }
                     }
                 }
             }
 
             // Markers are turned into real line breaks only once, after all pieces are joined.
-            strNewHTML.Replace("vbCrLf", "\r\n");
+            sbPlainText.Replace("vbCrLf", "\r\n");
 
-            return strNewHTML.ToString();
+            return sbPlainText.ToString();
         }
 
         /// <summary>
@@ -591,7 +591,7 @@ namespace CyviTia.AddinUtils
             }
         }
 
-        static private void ReplaceGreaterThanAndLessThanCodesWithAngleBrakets(ref string line)
+        static private void ReplaceGreaterThanAndLessThanCodesWithAngleBrackets(ref string line)
         {
             if (line.Contains(@"&lt;"))
             {
@@ -643,7 +643,7 @@ namespace CyviTia.AddinUtils
             if (!isHtml)
             {
                 //Body tag first is for plaintext email - now converted to html.
-                strTidyBody.Replace("<BODY>", "<BODY>" + strTahmoStyleStart);
+                strTidyBody.Replace("<BODY>", "<BODY>" + strTahomaStyleStart);
                 strTidyBody.Replace("</BODY>", strTahomaStyleEnd + "</BODY>");
             }
 

@@ -53,7 +53,7 @@ namespace CyviTia.AddinUtils
             {
                 if (word.Length > 0 && word != "at" && !word.IsNumber() && !word.IsAMorPM()
                     && !DateUtils.IsMonthName(word) && !DateUtils.IsDayName(word)
-                    && !word.IsNumberWithColonSeparater() && !word.IsNumberWithSlashSeparater())
+                    && !word.IsNumberWithColonSeparator() && !word.IsNumberWithSlashSeparator())
                 {
                     sb.Append(word);
                     sb.Append(" ");

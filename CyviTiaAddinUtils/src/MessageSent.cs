@@ -19,7 +19,7 @@ namespace CyviTia.AddinUtils
         {
             // Built before the search so the full header text can be shown to the user and
             // recorded if no date is found.
-            string lnes = LinesAsString(lines);
+            string linesAsString = LinesAsString(lines);
             DateTime sentOn = DateTime.MinValue;
             try
             {
@@ -43,7 +43,7 @@ namespace CyviTia.AddinUtils
             }
             catch (Exception ex)
             {
-                Log.Error(ex, "lines: " + lnes, "", false);
+                Log.Error(ex, "lines: " + linesAsString, "", false);
             }
             // Any exception above leaves sentOn at MinValue, so a parse failure also leads here.
             if (sentOn == DateTime.MinValue)
@@ -51,7 +51,7 @@ namespace CyviTia.AddinUtils
                 // With a single email the user is not prompted and MinValue is returned as it is.
                 if (SelectedCorrespondence.emailCount > 1)
                 {
-                    sentOn = RespondToMinDateTime(sentOn, lnes);
+                    sentOn = RespondToMinDateTime(sentOn, linesAsString);
                 }
             }
             return sentOn;
@@ -78,7 +78,7 @@ namespace CyviTia.AddinUtils
             }
             if (line.StartsWith("Le ") && (line.EndsWith("a écrit :") || line.EndsWith("a écrit:")))
             {
-                line = ChangeFrenchFormaTimeToEnglish(line);
+                line = ChangeFrenchFormatTimeToEnglish(line);
             }
             if (line.StartsWith("On ") && line.Contains("wrote:"))
             {
@@ -92,9 +92,9 @@ namespace CyviTia.AddinUtils
             // numbers, months, AM/PM and time or slash tokens.
             line = DateTimeStringWithUnwantedWordsRemoved(line);
             line = MessageUtils.TranslateMonth(line);
-            if (DateTime.TryParse(line, out var temp))
+            if (DateTime.TryParse(line, out var parsedDate))
             {
-                sentOn = temp;
+                sentOn = parsedDate;
             }
             else // Some emails have the colon omitted from the time element.
             {
@@ -116,9 +116,9 @@ namespace CyviTia.AddinUtils
                 }
                 if (sentOn == DateTime.MinValue)
                 {
-                    if (DateTime.TryParse(line, out var temp2))
+                    if (DateTime.TryParse(line, out var parsedDateWithDayAndMonthSwapped))
                     {
-                        sentOn = temp2;
+                        sentOn = parsedDateWithDayAndMonthSwapped;
                     }
                 }
             }
@@ -241,8 +241,8 @@ namespace CyviTia.AddinUtils
                 // Ordinals become bare numbers, so "1st" is kept as "1".
                 words[i] = MessageUtils.NumberWithAlphaSuffixRemoved(words[i]);
                 if (words[i].IsNumber() || words[i].IsAMorPM()
-                    || DateUtils.IsMonthName(words[i]) || words[i].IsNumberWithSlashSeparater()
-                    || words[i].IsNumberWithColonSeparater())
+                    || DateUtils.IsMonthName(words[i]) || words[i].IsNumberWithSlashSeparator()
+                    || words[i].IsNumberWithColonSeparator())
                 {
                     sb.Append(words[i]);
                     sb.Append(" ");
@@ -254,7 +254,7 @@ namespace CyviTia.AddinUtils
         /// Rewrites a French time "10 h 22 a.m." as "10:22 AM" and keeps the words on either side
         /// of it.
         /// </summary>
-        private static string ChangeFrenchFormaTimeToEnglish(string str)
+        private static string ChangeFrenchFormatTimeToEnglish(string str)
         {
             string[] words = str.Split(' ');
             string time = string.Empty;

@@ -69,7 +69,7 @@ namespace CyviTia.AddinUtils
         internal static bool LineIsSenderLine(string line)
         {
             if (LineStartsWithFromOrEquivalent(line)
-                || LineIsInOnXXXYYYWroteFormat(line))
+                || LineIsInOnDateSenderWroteFormat(line))
             {
                 return true;
             }
@@ -86,7 +86,7 @@ namespace CyviTia.AddinUtils
             {
                 return true;
             }
-            else if (LineIsInOnXXXYYYWroteFormat(line))
+            else if (LineIsInOnDateSenderWroteFormat(line))
             {
                 return true;
             }
@@ -182,7 +182,7 @@ namespace CyviTia.AddinUtils
         {
             return LineContainsItemInList(line, openingsForFromLine);
         }
-        internal static bool LineIsInOnXXXYYYWroteFormat(string line)
+        internal static bool LineIsInOnDateSenderWroteFormat(string line)
         {
             if (LineStartsWithItemInList(line, openingForOnDateSenderWroteLine)
                 && LineContainsItemInList(line, endingForOnDateSenderWroteLine))
@@ -363,19 +363,19 @@ namespace CyviTia.AddinUtils
         internal static string TranslateMonth(string line)
         {
             var words = line.Split(' ');
-            string monthEngFrench = string.Empty;
-            string monthFrench = string.Empty;
+            string monthAsWritten = string.Empty;
+            string monthInEnglish = string.Empty;
             foreach (var word in words)
             {
                 if (DateUtils.IsMonthName(word))
                 {
-                    monthEngFrench = word;
-                    monthFrench = DateUtils.Translate(word);
+                    monthAsWritten = word;
+                    monthInEnglish = DateUtils.Translate(word);
                 }
             }
-            if (monthEngFrench != string.Empty)
+            if (monthAsWritten != string.Empty)
             {
-                line = line.Replace(monthEngFrench, monthFrench);
+                line = line.Replace(monthAsWritten, monthInEnglish);
             }
             return line;
         }

@@ -43,12 +43,12 @@ namespace CyviTia.AddinUtils
         {
             Explorer explorer = null;
             MAPIFolder folder = null;
-            var currentFolder = string.Empty;
+            var currentFolderName = string.Empty;
             try
             {
                 explorer = Info.OutlookApplication.ActiveExplorer();
                 folder = explorer.CurrentFolder;
-                currentFolder = folder.Name;
+                currentFolderName = folder.Name;
             }
             catch (Exception ex)
             {
@@ -58,7 +58,7 @@ namespace CyviTia.AddinUtils
                 if (Marshal.IsComObject(folder)) Marshal.ReleaseComObject(folder);
             if (explorer != null)
                 if (Marshal.IsComObject(explorer)) Marshal.ReleaseComObject(explorer);
-            return currentFolder;
+            return currentFolderName;
         }
 
         /// <summary>
@@ -70,15 +70,15 @@ namespace CyviTia.AddinUtils
             Explorer explorer = null;
             MAPIFolder folder = null;
             View view = null;
-            var currentFolder = string.Empty;
-            var currentView = string.Empty;
+            var currentFolderName = string.Empty;
+            var currentViewName = string.Empty;
             try
             {
                 explorer = Info.OutlookApplication.ActiveExplorer();
                 folder = explorer.CurrentFolder;
-                currentFolder = folder.Name;
+                currentFolderName = folder.Name;
                 view = folder.CurrentView;
-                currentView = view.Name;
+                currentViewName = view.Name;
             }
             catch (Exception ex)
             {
@@ -92,7 +92,7 @@ namespace CyviTia.AddinUtils
                 if (Marshal.IsComObject(explorer)) Marshal.ReleaseComObject(explorer);
             // The result holds two lines, for example "Current folder: Inbox" followed by "Current
             // view: Compact".
-            return "Current folder: " + currentFolder + Environment.NewLine + "Current view: " + currentView;
+            return "Current folder: " + currentFolderName + Environment.NewLine + "Current view: " + currentViewName;
         }
 
         public static void DisplayCalendarFolder()
@@ -747,14 +747,14 @@ namespace CyviTia.AddinUtils
         {
             Microsoft.Office.Interop.Outlook.Items items = olFolder.Items;
 
-            dynamic mailItem = null;
+            dynamic item = null;
             while (olFolder.Items.Count > 0)
             {
                 // GetFirst is called on a new Items collection every pass, so the order depends on
                 // Outlook's default ordering. A deletion already made cannot shift the position of
                 // the next one.
-                mailItem = olFolder.Items.GetFirst();
-                mailItem.Delete();
+                item = olFolder.Items.GetFirst();
+                item.Delete();
             }
 
         }

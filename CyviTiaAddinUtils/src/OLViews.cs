@@ -18,10 +18,10 @@ namespace CyviTia.AddinUtils
 
         public static void RemoveInFolderColumnFromCurrentView()
         {
-            RemoveCoulmnFromCurrentview("In Folder");
+            RemoveColumnFromCurrentView("In Folder");
         }
 
-        public static Outlook.Views CalenderFolderViews()
+        public static Outlook.Views CalendarFolderViews()
         {
             Outlook.NameSpace ns = Info.OutlookApplication.GetNamespace("MAPI");
             Outlook.MAPIFolder folder = ns.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderCalendar);
@@ -130,7 +130,7 @@ namespace CyviTia.AddinUtils
             }
         }
 
-        private static void RemoveCoulmnFromCurrentview(string columnName)
+        private static void RemoveColumnFromCurrentView(string columnName)
         {
             Application.DoEvents();
             Outlook.TableView currentView = CurrentTableView();

@@ -57,7 +57,7 @@ namespace CyviTia.AddinUtils
                     // Only in separate-file mode do attachment names in the data set need to
                     // follow the chosen output format, because links in each message file point to
                     // them.
-                    SelectedCorrespondence.dsCorrespondence.UpdateAttachmentFileNamesToRefelectSelectedFileFormat();
+                    SelectedCorrespondence.dsCorrespondence.UpdateAttachmentFileNamesToReflectSelectedFileFormat();
                 }
                 switch (PfTOptions.SelectedFileOrganisation)
                 {
@@ -345,7 +345,7 @@ namespace CyviTia.AddinUtils
                         {
                             // The message is not an attachment, so it goes with the main HTML into
                             // the Word document
-                            AddPageBreakAtEndOfDocumentIfRequired(oWordApp, m); // Ensure the WdDocument starts a new page.
+                            AddPageBreakAtEndOfDocumentIfRequired(oWordApp, m); // Ensure the Word document starts a new page.
                             AddMessageToDoc(oDoc, dvrMessage, messageIndex, dmMessages.Count);
                             messageIndex++;
                         }
@@ -458,11 +458,11 @@ namespace CyviTia.AddinUtils
             string numberString = dvrMessage["Number"].ToString();
             // The Number column must hold an integer string. Otherwise Convert throws and the
             // catch in AddMessageToDoc skips this message.
-            int messageCount = Convert.ToInt32(numberString);
+            int messageNumber = Convert.ToInt32(numberString);
             string header = HTMLBuilder.MessageHeaderWithOptionalBookMarkAndPagebreak(dvrMessage["From"].ToString(),
                                                                                             (DateTime)dvrMessage["SentOn"],
                                                                                             false,
-                                                                                            messageCount,
+                                                                                            messageNumber,
                                                                                             dvrMessage["Subject"].ToString()
                                                                                       );
             // In this path the placeholder is replaced by the row's Number value with no
@@ -814,27 +814,27 @@ namespace CyviTia.AddinUtils
 
                 ShowFeedbackOnDocumentCreation(filePath);
 
-                string update = HTMLBuilder.MessageHeaderWithOptionalBookMarkAndPagebreak(message.From, message.SentOn, false, fileCount, "");
+                string header = HTMLBuilder.MessageHeaderWithOptionalBookMarkAndPagebreak(message.From, message.SentOn, false, fileCount, "");
                 // The header is rebuilt with an empty subject and placed between the stored HTML
                 // before and after the body, so each file stands on its own as a complete page.
-                string hmlText = message.HtmlBeforeBody + update + message.HTMLBody + message.HtmlAfterBody;
-                hmlText = ReplaceAttachmentNamesWithLinks(hmlText, (int)message["MessageID"]);
+                string htmlText = message.HtmlBeforeBody + header + message.HTMLBody + message.HtmlAfterBody;
+                htmlText = ReplaceAttachmentNamesWithLinks(htmlText, (int)message["MessageID"]);
 
                 // A working HTML copy is written to AppData under the output file's name. Word
                 // then imports it to make the PDF or Word file.
-                string p = Info.AppDataFolderPath + @"\" + Path.GetFileNameWithoutExtension(filePath) + ".html";
-                WriteTextToFile(hmlText, p);
+                string htmlWorkingPath = Info.AppDataFolderPath + @"\" + Path.GetFileNameWithoutExtension(filePath) + ".html";
+                WriteTextToFile(htmlText, htmlWorkingPath);
 
                 switch (PfTOptions.SelectedOutputType)
                 {
                     case PfTOptions.OutputType.HTML:
-                        WriteTextToFile(hmlText, filePath);
+                        WriteTextToFile(htmlText, filePath);
                         break;
                     case PfTOptions.OutputType.PDF:
-                        Output.CreatePdfFile(oWord, filePath, p);
+                        Output.CreatePdfFile(oWord, filePath, htmlWorkingPath);
                         break;
                     case PfTOptions.OutputType.Word:
-                        Output.CreateWordFile(oWord, filePath, p);
+                        Output.CreateWordFile(oWord, filePath, htmlWorkingPath);
                         break;
                 }
             }

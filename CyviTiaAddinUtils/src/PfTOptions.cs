@@ -35,7 +35,7 @@ namespace CyviTia.AddinUtils {
 		/// The value stored under this name is the integer of the OutputAllowed enum, not its text.
 		/// </summary>
 		public static string RegKeyOuputAllowedByLicence = "OutputAllowedByLicence";
-		public static string RegKeyOuputFolderPath = "OutputFolderPath";
+		public static string RegKeyOutputFolderPath = "OutputFolderPath";
 		public static string RegKeyPrintAttachments = "PrintAttachments";
 		public static string RegKeyProcessAppendedMessages = "ProcessAppendedMessages";
 		public static string RegKeyRemoveDivs = "RemoveDivs";
@@ -307,7 +307,7 @@ namespace CyviTia.AddinUtils {
 			IncludeMessagesInOutput = RegManager.BooleanFromRegValue(RegKeyIncludeMessagesInOutput);
 			KeepFormOpen = RegManager.BooleanFromRegValue(RegKeyKeepFormOpen);
 			SetOutputAllowedByLicenceAndOutputType = (OutputAllowed)RegManager.IntFromRegValue(RegKeyOuputAllowedByLicence);
-			OutputFolderPath = RegManager.Read(RegKeyOuputFolderPath);
+			OutputFolderPath = RegManager.Read(RegKeyOutputFolderPath);
 			PrintAttachments = RegManager.BooleanFromRegValue(RegKeyPrintAttachments);
 			ProcessAppendedMessages = RegManager.BooleanFromRegValue(RegKeyProcessAppendedMessages);
 			RemoveDivs = RegManager.BooleanFromRegValue(RegKeyRemoveDivs);
@@ -362,7 +362,7 @@ namespace CyviTia.AddinUtils {
 			RegManager.Write(RegKeyIncludeAttachmentsInOutputDocument, IncludeAttachmentsInDocument.ToString());
 			RegManager.Write(RegKeyKeepFormOpen, KeepFormOpen.ToString());
 			RegManager.Write(RegKeyOuputAllowedByLicence, ((int)SetOutputAllowedByLicenceAndOutputType).ToString());
-			RegManager.Write(RegKeyOuputFolderPath, OutputFolderPath);
+			RegManager.Write(RegKeyOutputFolderPath, OutputFolderPath);
 			RegManager.Write(RegKeyPrintAttachments, PrintAttachments.ToString());
 			RegManager.Write(RegKeyProcessAppendedMessages, ProcessAppendedMessages.ToString());
 			RegManager.Write(RegKeyRemoveDivs, RemoveDivs.ToString());

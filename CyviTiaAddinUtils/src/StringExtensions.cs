@@ -95,7 +95,7 @@ namespace CyviTia.AddinUtils
         /// <summary>
         /// A time such as "10:15" or "10:15:00".
         /// </summary>
-        public static bool IsNumberWithColonSeparater(this string word)
+        public static bool IsNumberWithColonSeparator(this string word)
         {
             return Regex.IsMatch(word, @"^\d+(:\d+)+$");
         }
@@ -103,7 +103,7 @@ namespace CyviTia.AddinUtils
         /// <summary>
         /// A date such as "3/4/2013".
         /// </summary>
-        public static bool IsNumberWithSlashSeparater(this string word)
+        public static bool IsNumberWithSlashSeparator(this string word)
         {
             return Regex.IsMatch(word, @"^\d+(/\d+)+$");
         }
@@ -114,7 +114,7 @@ namespace CyviTia.AddinUtils
         /// Keeps letters and white space only, so quotes, commas and digits go: "'Smith, John'"
         /// gives "Smith John".
         /// </summary>
-        public static string CharctersAndSpacesOnly(this string str)
+        public static string CharactersAndSpacesOnly(this string str)
         {
             return new string(str.Where(c => char.IsLetter(c) || char.IsWhiteSpace(c)).ToArray());
         }
@@ -148,7 +148,7 @@ namespace CyviTia.AddinUtils
         /// The text between the first pair of matching quotes, double or single: for
         /// "src=\"cid:image001.png\" alt=x" it is "cid:image001.png". Empty when there is no pair.
         /// </summary>
-        public static string TextWithinFirstSetOfBrackets(this string str)
+        public static string TextWithinFirstSetOfQuotes(this string str)
         {
             int start = str.IndexOfAny(new[] { '"', '\'' });
             int end = start < 0 ? -1 : str.IndexOf(str[start], start + 1);

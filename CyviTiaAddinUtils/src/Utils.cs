@@ -67,11 +67,11 @@ namespace CyviTia.AddinUtils
         public static string GetPathFromDialogBox(string defaultExtension)
         {
             //show the open file dialog box so the user can navigate to the database file
-            using var openFileDB = new OpenFileDialog {DefaultExt = defaultExtension};
+            using var openFileDialog = new OpenFileDialog {DefaultExt = defaultExtension};
             // The dialog result is not checked, so the return value is whatever FileName holds
             // after the user confirms or cancels.
-            openFileDB.ShowDialog();
-            return openFileDB.FileName;
+            openFileDialog.ShowDialog();
+            return openFileDialog.FileName;
         }
 
         public static void DeleteTempFoldersAndFilesOlderThanToday()
@@ -128,14 +128,14 @@ namespace CyviTia.AddinUtils
                 if (path.Length > 255)
                 {
                     Log.Record("AttachmentPath: " + path);
-                    var nameOnly = GetFilenameWithoutIllegalCharacters(path);
-                    nameOnly = Path.GetExtension(path);
-                    var lenOfExtAndDot = nameOnly.Length;
+                    var extension = GetFilenameWithoutIllegalCharacters(path);
+                    extension = Path.GetExtension(path);
+                    var lenOfExtAndDot = extension.Length;
                     // Keeps the first 255 minus extension length characters, then adds the
                     // extension back, so the result is exactly 255 long. For ".pdf", 251
                     // characters are kept.
                     var lenOfStringToUse = 255 - lenOfExtAndDot;
-                    path = path.Substring(0, lenOfStringToUse) + nameOnly;
+                    path = path.Substring(0, lenOfStringToUse) + extension;
                 }
             }
             catch (Exception)
@@ -157,21 +157,21 @@ namespace CyviTia.AddinUtils
                 return true;
 
             // Counts 8-byte blocks, rounded up. For example, a 20-byte file needs 3 reads.
-            var bytes = (int)Math.Ceiling((double)first.Length / BYTES_TO_READ);
+            var blockCount = (int)Math.Ceiling((double)first.Length / BYTES_TO_READ);
 
             using (var fs1 = first.OpenRead())
             using (var fs2 = second.OpenRead())
             {
-                var one = new byte[BYTES_TO_READ];
-                var two = new byte[BYTES_TO_READ];
+                var firstBlock = new byte[BYTES_TO_READ];
+                var secondBlock = new byte[BYTES_TO_READ];
 
-                for (var i = 0; i < bytes; i++)
+                for (var i = 0; i < blockCount; i++)
                 {
-                    fs1.Read(one, 0, BYTES_TO_READ);
-                    fs2.Read(two, 0, BYTES_TO_READ);
+                    fs1.Read(firstBlock, 0, BYTES_TO_READ);
+                    fs2.Read(secondBlock, 0, BYTES_TO_READ);
 
                     // Each block is compared as one Int64, eight bytes at a time.
-                    if (BitConverter.ToInt64(one, 0) != BitConverter.ToInt64(two, 0))
+                    if (BitConverter.ToInt64(firstBlock, 0) != BitConverter.ToInt64(secondBlock, 0))
                         return false;
                 }
             }

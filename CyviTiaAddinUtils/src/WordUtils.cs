@@ -17,7 +17,7 @@ namespace CyviTia.AddinUtils
         public static void BuildDoc()
         {
             Application oWord = null;
-            Document oPostsSorted = null;
+            Document oVisibleDoc = null;
             _Application wordApp = null;
             object _missing = Type.Missing;
             try
@@ -28,14 +28,14 @@ namespace CyviTia.AddinUtils
 
                 //create new document
                 var oDocs = oWord.Documents;
-                oPostsSorted = oDocs.Add(ref _missing, ref _missing, ref _missing, ref _missing);
+                oVisibleDoc = oDocs.Add(ref _missing, ref _missing, ref _missing, ref _missing);
 
                 // The HTML format makes Paste render the markup. This replaces the user's
                 // clipboard, and the Clipboard class needs an STA thread.
                 Clipboard.SetText(HTMLBuilder.HTMLOpeningBlock, TextDataFormat.Html);
                 // With both ends missing the range covers the whole document, so the paste fills
                 // it.
-                oPostsSorted.Range(ref _missing, ref _missing).Paste();
+                oVisibleDoc.Range(ref _missing, ref _missing).Paste();
                 
                 wordApp = (_Application)new Application();
                 wordApp.Visible = false;
@@ -47,15 +47,15 @@ namespace CyviTia.AddinUtils
                 foreach (Microsoft.Office.Interop.Word.Section wordSection in aDoc.Sections)
                 {
                     //Get the header range and add the header details.
-                    Microsoft.Office.Interop.Word.Range footerRange = wordSection.Headers[WdHeaderFooterIndex.wdHeaderFooterPrimary].Range;
-                    footerRange.ParagraphFormat.Alignment = WdParagraphAlignment.wdAlignParagraphCenter;
-                    footerRange.Font.ColorIndex = WdColorIndex.wdBlue;
-                    footerRange.Font.Size = 10;
-                    footerRange.Text = "Header text goes here";
+                    Microsoft.Office.Interop.Word.Range headerRange = wordSection.Headers[WdHeaderFooterIndex.wdHeaderFooterPrimary].Range;
+                    headerRange.ParagraphFormat.Alignment = WdParagraphAlignment.wdAlignParagraphCenter;
+                    headerRange.Font.ColorIndex = WdColorIndex.wdBlue;
+                    headerRange.Font.Size = 10;
+                    headerRange.Text = "Header text goes here";
                     // The page field goes in after the text, because setting the text replaces
                     // the whole range.
-                    footerRange.Collapse(WdCollapseDirection.wdCollapseEnd);
-                    footerRange.Fields.Add(footerRange, WdFieldType.wdFieldPage, 
+                    headerRange.Collapse(WdCollapseDirection.wdCollapseEnd);
+                    headerRange.Fields.Add(headerRange, WdFieldType.wdFieldPage, 
                         ref _missing, ref _missing);
                 }
 
@@ -236,7 +236,7 @@ namespace CyviTia.AddinUtils
                 WdSeekView.wdSeekCurrentPageFooter;
             object defObj = System.Reflection.Missing.Value;
             doc.ActiveWindow.Selection.TypeText(footerText + " \t Page ");
-            object nop = WdFieldType.wdFieldNumPages;
+            object numPages = WdFieldType.wdFieldNumPages;
             object page = WdFieldType.wdFieldPage;
 
             // Each field goes in at the selection, which TypeText has just moved forward. That is
@@ -245,7 +245,7 @@ namespace CyviTia.AddinUtils
                     ref page, ref defObj, ref defObj);
             doc.ActiveWindow.Selection.TypeText(" of ");
             doc.ActiveWindow.Selection.Fields.Add(doc.ActiveWindow.Selection.Range,
-                    ref nop, ref defObj, ref defObj);
+                    ref numPages, ref defObj, ref defObj);
             
             doc.ActiveWindow.ActivePane.View.SeekView =
                 WdSeekView.wdSeekMainDocument;

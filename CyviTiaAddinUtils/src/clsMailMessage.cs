@@ -110,7 +110,7 @@ namespace CyviTia.AddinUtils
         private string plainTextBodyBackup = string.Empty;
         private string htmlBodyBackup = string.Empty;
         private string entryID = string.Empty;
-        private string strTahmoStyleStart = "<span lang=EN-US style='font-size:10.0pt;font-family:" + Strings.Chr(34) + "Tahoma" + Strings.Chr(34) + "," + Strings.Chr(34) + "sans-serif" + Strings.Chr(34) + "'>";
+        private string strTahomaStyleStart = "<span lang=EN-US style='font-size:10.0pt;font-family:" + Strings.Chr(34) + "Tahoma" + Strings.Chr(34) + "," + Strings.Chr(34) + "sans-serif" + Strings.Chr(34) + "'>";
         private string strTahomaStyleEnd = "</span>";
         public Dictionary<string, string> attachmentNames;
         public List<clsSubMessage> subMessages;
@@ -180,7 +180,7 @@ namespace CyviTia.AddinUtils
             CreateEntryIDIfMissing(olEmail);
             AssembleHTMLBlocksAsStrings(olEmail.HTMLBody, olEmail.BodyFormat);
             Mail.SaveAttachmentsToTempFolderIfRequired(olEmail);
-            BuildArrayListOfHtmlMessages(true);
+            BuildListOfHtmlMessages(true);
             CreateSubMessageObjects();
             ProcessAttachments(olEmail);
 
@@ -277,7 +277,7 @@ namespace CyviTia.AddinUtils
         }
 
 
-        private void BuildArrayListOfHtmlMessages(bool AddFormatting)
+        private void BuildListOfHtmlMessages(bool AddFormatting)
         {
             List<int> MessageStarts = new List<int>();
             int i;
@@ -440,7 +440,7 @@ namespace CyviTia.AddinUtils
 
         private void FindStartPointsOfEachNewMessage(List<int> MessageStarts, string[] Elements)
         {
-            int intMailProgram = 0;
+            int intMessageStart = 0;
             int MsGrace = 0;
             try
             {
@@ -466,13 +466,13 @@ namespace CyviTia.AddinUtils
                             {
                                 MsGrace = 35;
                             }
-                            LookBackOverPreviousLinesForMessageStart(MessageStarts, Elements, ref intMailProgram, e);
+                            LookBackOverPreviousLinesForMessageStart(MessageStarts, Elements, ref intMessageStart, e);
                         }
                         // The "wrote:" test runs even when a header marker on the same element has
                         // already added a start, so a single element can add two starts.
                         if (Elements[e].Contains("wrote:") || Elements[e].Contains("a écrit"))
                         {
-                            CheckForOnDateTimeSenderWrote(MessageStarts, Elements, intMailProgram, e);
+                            CheckForOnDateTimeSenderWrote(MessageStarts, Elements, intMessageStart, e);
                         }
                     }
                     if (MsGrace > 0) { MsGrace--; }
@@ -654,7 +654,7 @@ namespace CyviTia.AddinUtils
                 string Attachments = Mail.AttachmentDisplayNames(oMail);
                 if (oMail.BodyFormat == OlBodyFormat.olFormatHTML)
                 {
-                    MessageBuilder.AppendLine(strTahmoStyleStart);
+                    MessageBuilder.AppendLine(strTahomaStyleStart);
                     MessageBuilder.AppendLine(string.Format("<B>From:</B> {0}<BR/>", FromText));
                     MessageBuilder.AppendLine(string.Format("<B>Sent:</B> {0}<BR/>", SentText));
                     MessageBuilder.AppendLine(string.Format("<B>To:</B> {0}<BR/>", ToText));
@@ -687,7 +687,7 @@ namespace CyviTia.AddinUtils
                 {
                     // Plain-format mails still get the HTML span and BR tags, because the heading
                     // is inserted into the HTML body text.
-                    MessageBuilder.AppendLine(strTahmoStyleStart);
+                    MessageBuilder.AppendLine(strTahomaStyleStart);
                     MessageBuilder.AppendLine(string.Format("From: {0}<BR/>", FromText));
                     MessageBuilder.AppendLine(string.Format("Sent: {0}<BR/>", SentText));
                     MessageBuilder.AppendLine(string.Format("To: {0}<BR/>", ToText));
@@ -726,7 +726,7 @@ namespace CyviTia.AddinUtils
         private void ProcessAttachments(MailItem oMail)
         {
             Attachments = new List<clsAttachment>();
-            string strFilName = string.Empty;
+            string strFileName = string.Empty;
             foreach (Attachment a in oMail.Attachments)
             {
                 // Only attachments that are not embedded are listed, but every attachment,
@@ -735,7 +735,7 @@ namespace CyviTia.AddinUtils
                 {
                     try
                     {
-                        strFilName = a.FileName;
+                        strFileName = a.FileName;
                         clsAttachment ag = new clsAttachment();
                         ag.DisplayName = a.DisplayName;
                         ag.FileExtension = System.IO.Path.GetExtension(a.FileName);
@@ -746,8 +746,8 @@ namespace CyviTia.AddinUtils
                     }
                     catch (Exception ex)
                     {
-                        MessageBox.Show(Info.ProductName + " was unable to process the attachment: " + strFilName + ".", Info.ProductName);
-                        Log.Error(ex, "Attachment: " + strFilName, "", false);
+                        MessageBox.Show(Info.ProductName + " was unable to process the attachment: " + strFileName + ".", Info.ProductName);
+                        Log.Error(ex, "Attachment: " + strFileName, "", false);
 
                     }
                 }
@@ -906,12 +906,12 @@ namespace CyviTia.AddinUtils
         private MailItem CreateAndMoveDummyMail()
         {
             NameSpace oNs = null;
-            MAPIFolder where = null;
+            MAPIFolder deletedItemsFolder = null;
             try
             {
                 //The next line creates a dummy message which also assists with the save error (message could not be saved because another message is currently being saved, try again later.
                 oNs = Info.OutlookApplication.GetNamespace("MAPI");
-               where = oNs.GetDefaultFolder(OlDefaultFolders.olFolderDeletedItems);
+               deletedItemsFolder = oNs.GetDefaultFolder(OlDefaultFolders.olFolderDeletedItems);
                try
                {
                    // Copy can fail for items in offline, non-readable stores. The fallback builds
@@ -932,7 +932,7 @@ namespace CyviTia.AddinUtils
                 // If Move fails, the catch only logs it, and the dummy (possibly unmoved or null)
                 // is still returned.
                 MailItem copy = olDummyMessage;
-                olDummyMessage = (MailItem)olDummyMessage.Move(where);
+                olDummyMessage = (MailItem)olDummyMessage.Move(deletedItemsFolder);
                 if (copy != olDummyMessage) if (System.Runtime.InteropServices.Marshal.IsComObject(copy)) System.Runtime.InteropServices.Marshal.ReleaseComObject(copy);
              }
             catch (Exception ex)
@@ -943,7 +943,7 @@ namespace CyviTia.AddinUtils
             {
                 if (!(oNs == null)) if (System.Runtime.InteropServices.Marshal.IsComObject(oNs)) System.Runtime.InteropServices.Marshal.ReleaseComObject(oNs);
                 oNs = null;
-                if (!(where == null)) if (System.Runtime.InteropServices.Marshal.IsComObject(where)) System.Runtime.InteropServices.Marshal.ReleaseComObject(where);
+                if (!(deletedItemsFolder == null)) if (System.Runtime.InteropServices.Marshal.IsComObject(deletedItemsFolder)) System.Runtime.InteropServices.Marshal.ReleaseComObject(deletedItemsFolder);
             }
             return olDummyMessage;
 
@@ -1129,13 +1129,13 @@ namespace CyviTia.AddinUtils
             string strHTML = subMessagesHTML[index].ToString();
             string strText = Mail.PlainText(strHTML);
             string[] lines = strText.Split(new string[] { "\r\n", "\n" }, StringSplitOptions.None);
-            bool hasTexteInIt = false;
+            bool hasTextInIt = false;
             bool allLinesHaveColons = true;
             for (int i = 0; i <= lines.Length - 1; i++)
             {
                 if (!string.IsNullOrEmpty(lines[i].Trim()))
                 {
-                    hasTexteInIt = true;
+                    hasTextInIt = true;
                     string line = lines[i].ToLower().Trim();
                     int colonPos = line.IndexOf(":");
                     if (colonPos == -1) allLinesHaveColons = false; //doesn't contain a colon
@@ -1146,7 +1146,7 @@ namespace CyviTia.AddinUtils
                     if (colonPos > -1 & colonPos > spacePos) allLinesHaveColons = false; //Doesn't start with the colon at the end of the heading
                 }
             }
-            if (hasTexteInIt)
+            if (hasTextInIt)
             {
                 if (allLinesHaveColons)
                 {

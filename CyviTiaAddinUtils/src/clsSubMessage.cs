@@ -10,7 +10,7 @@ namespace CyviTia.AddinUtils
         #region member variables
 
         private bool appended;
-        private DateTime recievedOn;
+        private DateTime receivedOn;
         private int attachmentCount;
         private string bodyHTML;
         private string bodyText;
@@ -49,8 +49,8 @@ namespace CyviTia.AddinUtils
 
         public DateTime ReceivedOn
         {
-            get { return recievedOn; }
-            set { recievedOn = value; }
+            get { return receivedOn; }
+            set { receivedOn = value; }
         }
 
         public string SentBy
@@ -335,7 +335,7 @@ namespace CyviTia.AddinUtils
             foreach (string part in parts)
             {
                 if ((!part.IsInteger() && !DateUtils.IsMonthName(part)) && (part != "at")
-                    && (!part.IsNumberWithColonSeparater()) && (!part.IsNumberWithSlashSeparater())
+                    && (!part.IsNumberWithColonSeparator()) && (!part.IsNumberWithSlashSeparator())
                   && !DateUtils.IsDayName(part))
                 {
                     output.Append(part);
@@ -455,8 +455,8 @@ namespace CyviTia.AddinUtils
 
             foreach (string part in parts)
             {
-                if ((part.IsNumber()) || (part.IsAMorPM()) || (DateUtils.IsMonthName(part)) || (part.IsNumberWithSlashSeparater())
-                    || (part.IsNumberWithColonSeparater()))
+                if ((part.IsNumber()) || (part.IsAMorPM()) || (DateUtils.IsMonthName(part)) || (part.IsNumberWithSlashSeparator())
+                    || (part.IsNumberWithColonSeparator()))
                 {
                     output.Append(part);
                     output.Append(" ");
@@ -490,7 +490,7 @@ namespace CyviTia.AddinUtils
                 
             }
             
-            name = name.CharctersAndSpacesOnly();
+            name = name.CharactersAndSpacesOnly();
             return name;
         }
 

@@ -638,14 +638,14 @@ Partial Public Class frmP4TMain
                 Dim i As Short
                 ' The count returned is the number of attachments left unselected as ineligible.
                 ' The message appears only when it is above zero.
-                i = SelectedCorrespondence.dsCorrespondence.SelectAllElligibleAttachments
+                i = SelectedCorrespondence.dsCorrespondence.SelectAllEligibleAttachments
                 If i > 0 Then
                     MessageBox.Show(InelligibleAttachmentMessage(i), _
                                     "PfT: Attachments")
                 End If
                 btn.Text = DeSelectAllAttachments
             Case DeSelectAllAttachments
-                SelectedCorrespondence.dsCorrespondence.DeselectAttachmnts()
+                SelectedCorrespondence.dsCorrespondence.DeselectAttachments()
                 btn.Text = SelectAllAttachments
         End Select
 

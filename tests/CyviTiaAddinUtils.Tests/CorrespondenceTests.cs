@@ -193,7 +193,7 @@ namespace CyviTia.AddinUtils.Tests
             ds.AddMessageRowsForEmailMessageAndAttachments(mail, "<p>Files attached</p>");
 
             Assert.Equal(new[] { true, true, true, false, false, false }, ds.Messages.Skip(1).Select(r => r.Selected));
-            Assert.Equal(2, ds.SelectAllElligibleAttachments());
+            Assert.Equal(2, ds.SelectAllEligibleAttachments());
             Assert.Equal(new[] { true, true, true, true, false, false }, ds.Messages.Skip(1).Select(r => r.Selected));
         }
 

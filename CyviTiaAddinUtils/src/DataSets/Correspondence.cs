@@ -152,7 +152,7 @@ namespace CyviTia.AddinUtils.DataSets
         public bool AllEligibleMessagesAreSelected { get { return MessageRows.All(m => m.Selected); } }
 
         /// <summary>Selects every attachment but Excel files and Outlook emails; returns how many of those there are.</summary>
-        public int SelectAllElligibleAttachments()
+        public int SelectAllEligibleAttachments()
         {
             int ineligible = 0;
             foreach (var attachment in AttachmentRows)
@@ -163,7 +163,7 @@ namespace CyviTia.AddinUtils.DataSets
             return ineligible;
         }
 
-        public void DeselectAttachmnts() { foreach (var attachment in AttachmentRows) attachment.Selected = false; }
+        public void DeselectAttachments() { foreach (var attachment in AttachmentRows) attachment.Selected = false; }
 
         #endregion
 
@@ -210,7 +210,7 @@ namespace CyviTia.AddinUtils.DataSets
         /// Names each attachment row after the file it is copied to in the output folder, as
         /// the chosen file-name format gives it.
         /// </summary>
-        public void UpdateAttachmentFileNamesToRefelectSelectedFileFormat()
+        public void UpdateAttachmentFileNamesToReflectSelectedFileFormat()
         {
             foreach (var row in AttachmentRows)
             {

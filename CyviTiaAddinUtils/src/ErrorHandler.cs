@@ -545,9 +545,8 @@ namespace CyviTia.AddinUtils
             sb.AppendLine("If you click Yes an email will sent to CyviTia with details of the error.");
             sb.AppendLine();
             sb.AppendLine("This will help them track down and fix problems as they come to light.");
-            string msg = sb.ToString();
             if (
-                MessageBox.Show(msg, "The was a problem in " + Info.ProductName, MessageBoxButtons.YesNo)
+                MessageBox.Show(sb.ToString(), "The was a problem in " + Info.ProductName, MessageBoxButtons.YesNo)
                 == DialogResult.Yes)
             {
                 return true;

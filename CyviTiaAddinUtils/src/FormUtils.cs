@@ -114,7 +114,7 @@ namespace CyviTia.AddinUtils
             }
 
             // Use our own font. Because we CAN.
-            Font _tabFont = new Font("Arial", (float)10.0, FontStyle.Bold, GraphicsUnit.Pixel);
+            Font _tabFont = new Font("Arial", 10f, FontStyle.Bold, GraphicsUnit.Pixel);
 
             // Draw string. Center the text.
             StringFormat _stringFlags = new StringFormat();
@@ -143,10 +143,8 @@ namespace CyviTia.AddinUtils
 
         public static void CentreInParent(Control ctrl)
         {
-            Control parent = ctrl.Parent;
             // Centres horizontally only, and needs the control to already have a parent.
-            int newLeft = (parent.Width - ctrl.Width) / 2;
-            ctrl.Left = newLeft;
+            ctrl.Left = (ctrl.Parent.Width - ctrl.Width) / 2;
         }
 
         public static double ScreenMagnification(Form frm)

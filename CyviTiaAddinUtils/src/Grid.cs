@@ -18,7 +18,7 @@ namespace CyviTia.AddinUtils
             DataGridView thisGrid = (DataGridView)sender;
             // RowIndex is zero-based, so the first row shows "1".
             string strRowNumber = (e.RowIndex + 1).ToString();
-            Font stFont = new Font("Tahoma", 8, FontStyle.Bold, GraphicsUnit.Point, Convert.ToByte(0));
+            Font stFont = new Font("Tahoma", 8, FontStyle.Bold, GraphicsUnit.Point, 0);
             
             StringFormat stringFormat = new StringFormat();
             stringFormat.Alignment = StringAlignment.Center;

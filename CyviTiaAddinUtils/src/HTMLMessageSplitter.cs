@@ -770,8 +770,7 @@ namespace CyviTia.AddinUtils
         public static string GetFileNameFromURL(string url)
         {
             string[] parts = url.Split('/');
-            string fileName = parts[parts.Length - 1];
-            return fileName;
+            return parts[parts.Length - 1];
         }
 
         /// <summary>

@@ -311,9 +311,7 @@ namespace CyviTia.AddinUtils
             }
             else
             {
-                string bitness = string.Empty;
-                bitness =GetOutlookBitnessValue(keyPath); 
-                if (bitness.Contains("x86"))
+                if (GetOutlookBitnessValue(keyPath).Contains("x86"))
                 {
                     return "(32 bit)";
                 }
@@ -374,9 +372,7 @@ namespace CyviTia.AddinUtils
 
         private static string GetOutlookBitnessValueFromLocalMachine(string subKeyPath)
         {
-            string outlookBitness = string.Empty;
-            outlookBitness = Registry.LocalMachine.OpenSubKey(subKeyPath).GetValue("Bitness").ToString();
-            return outlookBitness;
+            return Registry.LocalMachine.OpenSubKey(subKeyPath).GetValue("Bitness").ToString();
         }
 
         private static string GetOutlookBitnessFromCurrentUser(string subKeyPath)
@@ -827,8 +823,7 @@ namespace CyviTia.AddinUtils
         {
             get 
             {
-                string supportEmail = "support@cyvitia.example";
-                return supportEmail;
+                return "support@cyvitia.example";
             }
         }
         #endregion

@@ -424,9 +424,7 @@ namespace CyviTia.AddinUtils
         /// </summary>
         private static string IndentString()
         {
-            string str = string.Empty;
-            str = " ".PadRight(indentCount);
-            return str;
+            return " ".PadRight(indentCount);
         }
         #endregion
     }

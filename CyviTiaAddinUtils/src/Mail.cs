@@ -53,12 +53,7 @@ namespace CyviTia.AddinUtils
 
         static internal string SaveFilesAndReturnHTML(OL.MailItem olMail)
         {
-            string emailHTMLString = string.Empty;
-
-            emailHTMLString = olMail.HTMLBody;
-
-
-            return emailHTMLString;
+            return olMail.HTMLBody;
         }
 
         /// <summary>
@@ -78,9 +73,7 @@ namespace CyviTia.AddinUtils
             olMail.SaveAs(sSaveMailPath, OL.OlSaveAsType.olHTML);
 
             // Generate HTML
-            var emailHtmlString = FileUtils.ReadTextFile(sSaveMailPath);
-
-            return emailHtmlString;
+            return FileUtils.ReadTextFile(sSaveMailPath);
         }
 
         public static void CreateAndSetTempFilesFolder(OL.MailItem oMail)
@@ -409,8 +402,7 @@ namespace CyviTia.AddinUtils
                         byte[] imageBytes = m.ToArray();
 
                         // Convert byte[] to Base64 String
-                        string base64String = Convert.ToBase64String(imageBytes);
-                        return base64String;
+                        return Convert.ToBase64String(imageBytes);
                     }
                 }
             }

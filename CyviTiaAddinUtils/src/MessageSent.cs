@@ -215,8 +215,7 @@ namespace CyviTia.AddinUtils
                 frm.ShowDialog();
                 if (frm.DialogResult == DialogResult.OK)
                 {
-                    DateTime dt = frm.datePicker.Value.Date + frm.timePicker.Value.TimeOfDay;
-                    return dt;
+                    return frm.datePicker.Value.Date + frm.timePicker.Value.TimeOfDay;
                 }
                 else
                 {

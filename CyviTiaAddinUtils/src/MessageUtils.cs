@@ -350,8 +350,7 @@ namespace CyviTia.AddinUtils
             }
             else
             {
-                var name = NameWithoutEmailAddress(correspondents);
-                return name;
+                return NameWithoutEmailAddress(correspondents);
             }
         }
         #endregion

@@ -289,8 +289,7 @@ namespace CyviTia.AddinUtils
 
         public static int CurrentFolderItemCount()
         {
-            var items = GetCurrentFolderItems();
-            return items.Count;
+            return GetCurrentFolderItems().Count;
         }
 
         public static ContactItem GetCurrentContactItem()
@@ -372,8 +371,7 @@ namespace CyviTia.AddinUtils
                 if (Marshal.IsComObject(folder)) Marshal.ReleaseComObject(folder);
             if (itemType == OlItemType.olMailItem)
             {
-                Selection selection = GetSelection();
-                return selection;
+                return GetSelection();
             }
             else
             {
@@ -721,7 +719,7 @@ namespace CyviTia.AddinUtils
         public static string ListOfAttachments(Microsoft.Office.Interop.Outlook.MailItem oMail)
         {
             int j = 0;
-            var attachmentCount = (int)oMail.Attachments.Count;
+            var attachmentCount = oMail.Attachments.Count;
             System.Text.StringBuilder attachList = new System.Text.StringBuilder();
             foreach (Microsoft.Office.Interop.Outlook.Attachment oAttach in oMail.Attachments)
             {

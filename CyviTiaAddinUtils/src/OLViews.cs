@@ -59,15 +59,13 @@ namespace CyviTia.AddinUtils
         {
             Outlook.MAPIFolder oFolder = null;
             Outlook.View view = null;
-            Outlook.TableView returnView = null;
             try
             {
                 oFolder = OLUtils.CurrentFolder;
                 view = oFolder.CurrentView;
                 if (view is Outlook.TableView)
                 {
-                    returnView = (Outlook.TableView)view;
-                    return returnView;
+                    return (Outlook.TableView)view;
                 }
                 return null;
             }

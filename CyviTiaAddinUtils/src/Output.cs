@@ -938,8 +938,7 @@ namespace CyviTia.AddinUtils
                     break;
             }
 
-            string result = Utils.GetFilenameWithoutIllegalCharacters(sb.ToString());
-            return result;
+            return Utils.GetFilenameWithoutIllegalCharacters(sb.ToString());
         }
 
         private static string ShortDateAndTimeString(DateTime dt)

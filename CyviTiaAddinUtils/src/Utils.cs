@@ -50,8 +50,7 @@ namespace CyviTia.AddinUtils
         /// </summary>
         public static string CheckSearchStringForApostrophes(string str)
         {
-            var i = str.IndexOf("'");
-            if (i >= 0)
+            if (str.IndexOf("'") >= 0)
             {
                 str = str.Replace("'", "''");
             }

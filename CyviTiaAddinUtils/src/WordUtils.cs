@@ -37,7 +37,7 @@ namespace CyviTia.AddinUtils
                 // it.
                 oVisibleDoc.Range(ref _missing, ref _missing).Paste();
                 
-                wordApp = (_Application)new Application();
+                wordApp = new Application();
                 wordApp.Visible = false;
                 object _missingObj = System.Reflection.Missing.Value;
 

@@ -138,8 +138,7 @@ namespace CyviTia.AddinUtils
             {
                 // The folder id is the SentOn tick count, so two mails sent in the same tick share
                 // one temp folder. One example value is 638000000000000000.
-                string val = olMail.SentOn.Ticks.ToString();
-                return val;
+                return olMail.SentOn.Ticks.ToString();
             }
         }
         public string TempFolderPath
@@ -193,8 +192,7 @@ namespace CyviTia.AddinUtils
             // copy.
             if (string.IsNullOrEmpty(oMail.EntryID) || entryID == "00000000-0000-0000-0000-000000000000")
             {
-                var guid = Guid.NewGuid();
-                entryID = guid.ToString();
+                entryID = Guid.NewGuid().ToString();
                 treatFolderAsReadOnly = true;
             }
             else

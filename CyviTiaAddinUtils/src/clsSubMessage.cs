@@ -412,14 +412,12 @@ namespace CyviTia.AddinUtils
             // Kind.
             if (DateTime.TryParse(strDate, out date1) & DateTime.TryParse(strTime, out time1))
             {
-                var output = new DateTime(date1.Year,
+                return new DateTime(date1.Year,
                                   date1.Month,
                                   date1.Day,
                                   time1.Hour,
                                   time1.Minute,
                                   time1.Second);
-
-                return output;
             }
             else
             {

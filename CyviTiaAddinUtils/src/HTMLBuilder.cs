@@ -242,7 +242,7 @@ namespace CyviTia.AddinUtils
             sbEmbedOnly.Append(@" title=");
 
             sbEmbedOnly.Append(Strings.Chr(34));
-            string altText = WebUtility.HtmlEncode(drvMessage["Subject"].ToString()); ;
+            string altText = WebUtility.HtmlEncode(drvMessage["Subject"].ToString());
             sbEmbedOnly.Append(altText);
             sbEmbedOnly.Append(Strings.Chr(34));
 

@@ -106,7 +106,7 @@ namespace CyviTia.AddinUtils
 
         #endregion
 
-        #region Ger Windows info methods
+        #region Get Windows info methods
 
         private static void GetWindowsInfo()
         {
@@ -1081,7 +1081,7 @@ namespace CyviTia.AddinUtils
         }
         #endregion
 
-        #region Methods for finding email address usinlg MAPI
+        #region Methods for finding email address using MAPI
 
         private static string GetSMTPAddressViaOutlookObjectModel(AddressEntry entry)
         {

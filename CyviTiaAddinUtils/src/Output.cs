@@ -537,8 +537,7 @@ namespace CyviTia.AddinUtils
             // their place.
             if (fileName.ToLower().EndsWith(".msg"))
             {
-                string text = "The text of an Outlook .msg file has not been added.";
-                var paragraph = WordUtils.AddFinalParagraph(oDoc, text, true, false);
+                WordUtils.AddFinalParagraph(oDoc, "The text of an Outlook .msg file has not been added.", true, false);
             }
             else
             {
@@ -1277,16 +1276,13 @@ namespace CyviTia.AddinUtils
             info.CreateNoWindow = true;
             info.UseShellExecute = true;
 
-            Process printProcess = new Process();
-            printProcess.StartInfo = info;
-
             // The Process object is disposed when the block ends, but the print application itself
             // keeps running.
-            using (Process p = printProcess)
+            using (Process printProcess = new Process { StartInfo = info })
             {
                 try
                 {
-                    p.Start();
+                    printProcess.Start();
                 }
                 catch (Exception ex)
                 {

@@ -254,7 +254,7 @@ namespace CyviTia.AddinUtils {
 			Log.WriteToFile();
 		}
 		// If datastore does not pick up user preferences, then defaults are True.
-		#region PRocessOptions
+		#region ProcessOptions
 		public static void SetProcessOptionsToDefaultFirstTimePerSession() {
 			if (!defaultsHaveBeenReset) {
 				ProcessAppendedMessages = true;

@@ -451,10 +451,9 @@ namespace CyviTia.AddinUtils
                     if (MsGrace == 0)
                     {
                         blnMessageStartFound = false;
-                        // The doubled negations are the same as a plain Contains.
-                        if (!(!(Elements[e].Contains("From:")))|| // English MS Outlook
+                        if ((Elements[e].Contains("From:"))|| // English MS Outlook
 
-                             !(!(Elements[e].Contains("De&nbsp;:")))|| //French MS Outlook
+                             (Elements[e].Contains("De&nbsp;:"))|| //French MS Outlook
 
                               (Elements[e].Contains("Expéditeur:"))|| // Norwegian MS Outlook
                               

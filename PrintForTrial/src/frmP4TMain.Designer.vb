@@ -27,7 +27,7 @@ Partial Class frmP4TMain
         Me.lblSummary3a = New System.Windows.Forms.Label()
         Me.lblSummary2a = New System.Windows.Forms.Label()
         Me.lblSummary1a = New System.Windows.Forms.Label()
-        Me.lblCover = New System.Windows.Forms.Label()
+        Me.lblLoadIntro = New System.Windows.Forms.Label()
         Me.tabSenders = New System.Windows.Forms.TabPage()
         Me.sendersFlowLayoutPanel = New System.Windows.Forms.FlowLayoutPanel()
         Me.Panel4 = New System.Windows.Forms.Panel()
@@ -74,7 +74,7 @@ Partial Class frmP4TMain
         Me.grpNavigation = New System.Windows.Forms.GroupBox()
         Me.Label11 = New System.Windows.Forms.Label()
         Me.chkRemoveDivs = New System.Windows.Forms.CheckBox()
-        Me.CheckBox1 = New System.Windows.Forms.CheckBox()
+        Me.chkBookmarks = New System.Windows.Forms.CheckBox()
         Me.Label8 = New System.Windows.Forms.Label()
         Me.lblHeaderExample = New System.Windows.Forms.Label()
         Me.Label10 = New System.Windows.Forms.Label()
@@ -93,7 +93,7 @@ Partial Class frmP4TMain
         Me.grpContent = New System.Windows.Forms.GroupBox()
         Me.Label9 = New System.Windows.Forms.Label()
         Me.chkPrintMessages = New System.Windows.Forms.CheckBox()
-        Me.chkCoverPage2 = New System.Windows.Forms.CheckBox()
+        Me.chkPrintCoverPage = New System.Windows.Forms.CheckBox()
         Me.Label7 = New System.Windows.Forms.Label()
         Me.tabCoverPage = New System.Windows.Forms.TabPage()
         Me.grpIntroduction = New System.Windows.Forms.GroupBox()
@@ -124,7 +124,7 @@ Partial Class frmP4TMain
         Me.Label25 = New System.Windows.Forms.Label()
         Me.tabPreview = New System.Windows.Forms.TabPage()
         Me.Panel7 = New System.Windows.Forms.Panel()
-        Me.WebBrowser1 = New System.Windows.Forms.WebBrowser()
+        Me.WebBrowserForPreview = New System.Windows.Forms.WebBrowser()
         Me.lblPreview = New System.Windows.Forms.Label()
         Me.Label30 = New System.Windows.Forms.Label()
         Me.tabOutput = New System.Windows.Forms.TabPage()
@@ -156,7 +156,7 @@ Partial Class frmP4TMain
         Me.Panel2 = New System.Windows.Forms.Panel()
         Me.chkTabsOnLeft = New System.Windows.Forms.CheckBox()
         Me.btnHelpsplitting = New System.Windows.Forms.Button()
-        Me.RadButtonLicence = New System.Windows.Forms.Button()
+        Me.btnRegister = New System.Windows.Forms.Button()
         Me.TabControl1.SuspendLayout()
         Me.tabLoad.SuspendLayout()
         Me.grpCorrespondenceOverview.SuspendLayout()
@@ -238,7 +238,7 @@ Partial Class frmP4TMain
         Me.tabLoad.Controls.Add(Me.lblLoadingFeedback)
         Me.tabLoad.Controls.Add(Me.Label3)
         Me.tabLoad.Controls.Add(Me.grpCorrespondenceOverview)
-        Me.tabLoad.Controls.Add(Me.lblCover)
+        Me.tabLoad.Controls.Add(Me.lblLoadIntro)
         Me.tabLoad.Controls.Add(Me.btnHelpsplitting)
         Me.tabLoad.Location = New System.Drawing.Point(254, 4)
         Me.tabLoad.Name = "tabLoad"
@@ -432,18 +432,18 @@ Partial Class frmP4TMain
         Me.lblSummary1a.TabIndex = 11
         Me.lblSummary1a.Text = "processing"
         '
-        'lblCover
+        'lblLoadIntro
         '
-        Me.lblCover.Anchor = CType((((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
+        Me.lblLoadIntro.Anchor = CType((((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
             Or System.Windows.Forms.AnchorStyles.Left) _
             Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.lblCover.BackColor = System.Drawing.Color.Transparent
-        Me.lblCover.Font = New System.Drawing.Font("Segoe UI", 9.75!, System.Drawing.FontStyle.Italic, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.lblCover.Location = New System.Drawing.Point(18, 223)
-        Me.lblCover.Name = "lblCover"
-        Me.lblCover.Padding = New System.Windows.Forms.Padding(0, 20, 0, 0)
-        Me.lblCover.Size = New System.Drawing.Size(761, 324)
-        Me.lblCover.TabIndex = 17
+        Me.lblLoadIntro.BackColor = System.Drawing.Color.Transparent
+        Me.lblLoadIntro.Font = New System.Drawing.Font("Segoe UI", 9.75!, System.Drawing.FontStyle.Italic, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.lblLoadIntro.Location = New System.Drawing.Point(18, 223)
+        Me.lblLoadIntro.Name = "lblLoadIntro"
+        Me.lblLoadIntro.Padding = New System.Windows.Forms.Padding(0, 20, 0, 0)
+        Me.lblLoadIntro.Size = New System.Drawing.Size(761, 324)
+        Me.lblLoadIntro.TabIndex = 17
         '
         'tabSenders
         '
@@ -887,7 +887,7 @@ Partial Class frmP4TMain
         '
         Me.grpNavigation.Controls.Add(Me.Label11)
         Me.grpNavigation.Controls.Add(Me.chkRemoveDivs)
-        Me.grpNavigation.Controls.Add(Me.CheckBox1)
+        Me.grpNavigation.Controls.Add(Me.chkBookmarks)
         Me.grpNavigation.Controls.Add(Me.Label8)
         Me.grpNavigation.Controls.Add(Me.lblHeaderExample)
         Me.grpNavigation.Controls.Add(Me.Label10)
@@ -934,19 +934,19 @@ Partial Class frmP4TMain
         Me.chkRemoveDivs.Text = "Remove &DIVs from HTML code"
         Me.chkRemoveDivs.UseVisualStyleBackColor = False
         '
-        'CheckBox1
+        'chkBookmarks
         '
-        Me.CheckBox1.BackColor = System.Drawing.Color.Transparent
-        Me.CheckBox1.Checked = True
-        Me.CheckBox1.CheckState = System.Windows.Forms.CheckState.Checked
-        Me.CheckBox1.Enabled = False
-        Me.CheckBox1.Font = New System.Drawing.Font("Segoe UI", 9.75!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.CheckBox1.Location = New System.Drawing.Point(74, 66)
-        Me.CheckBox1.Name = "CheckBox1"
-        Me.CheckBox1.Size = New System.Drawing.Size(225, 21)
-        Me.CheckBox1.TabIndex = 59
-        Me.CheckBox1.Text = "Bookmarks"
-        Me.CheckBox1.UseVisualStyleBackColor = False
+        Me.chkBookmarks.BackColor = System.Drawing.Color.Transparent
+        Me.chkBookmarks.Checked = True
+        Me.chkBookmarks.CheckState = System.Windows.Forms.CheckState.Checked
+        Me.chkBookmarks.Enabled = False
+        Me.chkBookmarks.Font = New System.Drawing.Font("Segoe UI", 9.75!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.chkBookmarks.Location = New System.Drawing.Point(74, 66)
+        Me.chkBookmarks.Name = "chkBookmarks"
+        Me.chkBookmarks.Size = New System.Drawing.Size(225, 21)
+        Me.chkBookmarks.TabIndex = 59
+        Me.chkBookmarks.Text = "Bookmarks"
+        Me.chkBookmarks.UseVisualStyleBackColor = False
         '
         'Label8
         '
@@ -1109,7 +1109,7 @@ Partial Class frmP4TMain
         '
         Me.grpContent.Controls.Add(Me.Label9)
         Me.grpContent.Controls.Add(Me.chkPrintMessages)
-        Me.grpContent.Controls.Add(Me.chkCoverPage2)
+        Me.grpContent.Controls.Add(Me.chkPrintCoverPage)
         Me.grpContent.Dock = System.Windows.Forms.DockStyle.Top
         Me.grpContent.Font = New System.Drawing.Font("Microsoft Sans Serif", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.grpContent.ForeColor = System.Drawing.SystemColors.ControlText
@@ -1144,18 +1144,18 @@ Partial Class frmP4TMain
         Me.chkPrintMessages.Text = "Include all selected &messages"
         Me.chkPrintMessages.UseVisualStyleBackColor = True
         '
-        'chkCoverPage2
+        'chkPrintCoverPage
         '
-        Me.chkCoverPage2.AutoSize = True
-        Me.chkCoverPage2.Checked = True
-        Me.chkCoverPage2.CheckState = System.Windows.Forms.CheckState.Checked
-        Me.chkCoverPage2.Font = New System.Drawing.Font("Microsoft Sans Serif", 9.75!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.chkCoverPage2.Location = New System.Drawing.Point(75, 19)
-        Me.chkCoverPage2.Name = "chkCoverPage2"
-        Me.chkCoverPage2.Size = New System.Drawing.Size(247, 20)
-        Me.chkCoverPage2.TabIndex = 0
-        Me.chkCoverPage2.Text = "Include &cover page and message list"
-        Me.chkCoverPage2.UseVisualStyleBackColor = True
+        Me.chkPrintCoverPage.AutoSize = True
+        Me.chkPrintCoverPage.Checked = True
+        Me.chkPrintCoverPage.CheckState = System.Windows.Forms.CheckState.Checked
+        Me.chkPrintCoverPage.Font = New System.Drawing.Font("Microsoft Sans Serif", 9.75!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.chkPrintCoverPage.Location = New System.Drawing.Point(75, 19)
+        Me.chkPrintCoverPage.Name = "chkPrintCoverPage"
+        Me.chkPrintCoverPage.Size = New System.Drawing.Size(247, 20)
+        Me.chkPrintCoverPage.TabIndex = 0
+        Me.chkPrintCoverPage.Text = "Include &cover page and message list"
+        Me.chkPrintCoverPage.UseVisualStyleBackColor = True
         '
         'Label7
         '
@@ -1517,7 +1517,7 @@ Partial Class frmP4TMain
         '
         Me.Panel7.BackColor = System.Drawing.SystemColors.ControlLight
         Me.Panel7.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
-        Me.Panel7.Controls.Add(Me.WebBrowser1)
+        Me.Panel7.Controls.Add(Me.WebBrowserForPreview)
         Me.Panel7.Dock = System.Windows.Forms.DockStyle.Fill
         Me.Panel7.Location = New System.Drawing.Point(10, 204)
         Me.Panel7.Name = "Panel7"
@@ -1525,17 +1525,17 @@ Partial Class frmP4TMain
         Me.Panel7.Size = New System.Drawing.Size(769, 343)
         Me.Panel7.TabIndex = 21
         '
-        'WebBrowser1
+        'WebBrowserForPreview
         '
-        Me.WebBrowser1.Dock = System.Windows.Forms.DockStyle.Fill
-        Me.WebBrowser1.IsWebBrowserContextMenuEnabled = False
-        Me.WebBrowser1.Location = New System.Drawing.Point(5, 5)
-        Me.WebBrowser1.MinimumSize = New System.Drawing.Size(20, 20)
-        Me.WebBrowser1.Name = "WebBrowser1"
-        Me.WebBrowser1.Size = New System.Drawing.Size(757, 331)
-        Me.WebBrowser1.TabIndex = 20
-        Me.WebBrowser1.Url = New System.Uri("", System.UriKind.Relative)
-        Me.WebBrowser1.WebBrowserShortcutsEnabled = False
+        Me.WebBrowserForPreview.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.WebBrowserForPreview.IsWebBrowserContextMenuEnabled = False
+        Me.WebBrowserForPreview.Location = New System.Drawing.Point(5, 5)
+        Me.WebBrowserForPreview.MinimumSize = New System.Drawing.Size(20, 20)
+        Me.WebBrowserForPreview.Name = "WebBrowserForPreview"
+        Me.WebBrowserForPreview.Size = New System.Drawing.Size(757, 331)
+        Me.WebBrowserForPreview.TabIndex = 20
+        Me.WebBrowserForPreview.Url = New System.Uri("", System.UriKind.Relative)
+        Me.WebBrowserForPreview.WebBrowserShortcutsEnabled = False
         '
         'lblPreview
         '
@@ -1569,7 +1569,7 @@ Partial Class frmP4TMain
         Me.tabOutput.Controls.Add(Me.Label5)
         Me.tabOutput.Controls.Add(Me.Label4)
         Me.tabOutput.Controls.Add(Me.WebBrowserForPrinting)
-        Me.tabOutput.Controls.Add(Me.RadButtonLicence)
+        Me.tabOutput.Controls.Add(Me.btnRegister)
         Me.tabOutput.ImageIndex = 1
         Me.tabOutput.Location = New System.Drawing.Point(254, 4)
         Me.tabOutput.Name = "tabOutput"
@@ -1904,14 +1904,14 @@ Partial Class frmP4TMain
         Me.btnHelpsplitting.Text = "How messages are split"
         Me.btnHelpsplitting.UseVisualStyleBackColor = True
         '
-        'RadButtonLicence
+        'btnRegister
         '
-        Me.RadButtonLicence.Location = New System.Drawing.Point(9, 445)
-        Me.RadButtonLicence.Name = "RadButtonLicence"
-        Me.RadButtonLicence.Size = New System.Drawing.Size(100, 35)
-        Me.RadButtonLicence.TabIndex = 63
-        Me.RadButtonLicence.Text = "&Register"
-        Me.RadButtonLicence.UseVisualStyleBackColor = True
+        Me.btnRegister.Location = New System.Drawing.Point(9, 445)
+        Me.btnRegister.Name = "btnRegister"
+        Me.btnRegister.Size = New System.Drawing.Size(100, 35)
+        Me.btnRegister.TabIndex = 63
+        Me.btnRegister.Text = "&Register"
+        Me.btnRegister.UseVisualStyleBackColor = True
         '
         'frmP4TMain
         '
@@ -1979,6 +1979,6 @@ Partial Class frmP4TMain
 
     End Sub
     Friend WithEvents btnHelpsplitting As System.Windows.Forms.Button
-    Friend WithEvents RadButtonLicence As System.Windows.Forms.Button
+    Friend WithEvents btnRegister As System.Windows.Forms.Button
 
 End Class

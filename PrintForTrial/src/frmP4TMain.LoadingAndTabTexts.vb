@@ -48,7 +48,7 @@ Partial Public Class frmP4TMain
     ''' <summary>
     ''' Loading is done here rather than in Load. Exit Sub inside the Try still runs the Finally
     ''' block, so closing or showing the summary depends only on
-    ''' SelectedCorrespondence.CancelProcess, not on the value of OK.
+    ''' SelectedCorrespondence.CancelProcess, not on what Process returns.
     ''' </summary>
     Private Sub frmP4TMain_Shown(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Shown
         ' Also start everything off when form has finished loading
@@ -56,8 +56,7 @@ Partial Public Class frmP4TMain
             SetControlsToReflectPfTOptions()
             ' Must run first, because the sender list, the binding source and the summary labels
             ' below all read dsCorrespondence after it has been filled.
-            Dim OK As Boolean = SelectedCorrespondence.Process(lblLoadingFeedback, HTMLMessageSplitter.SplitMethod.ByText)
-            If Not OK Then Exit Sub
+            If Not SelectedCorrespondence.Process(lblLoadingFeedback, HTMLMessageSplitter.SplitMethod.ByText) Then Exit Sub
             _SendFeedback = False
             ' A fresh list each time the form is shown. BuildListOfSenders fills it, and
             ' SetLoadTabText reads its Count, so this has to happen before both.
@@ -103,8 +102,8 @@ Partial Public Class frmP4TMain
     End Sub
 
     Private Sub SetLoadTabText()
-        lblCover.Text = GetIntroLabel()
-        Dim dvw As DataRowView
+        lblLoadIntro.Text = GetIntroLabel()
+        Dim drvEarliest As DataRowView
 
         ' The layout depends on how many emails were selected. With several, it summarises counts
         ' and the date range. With one, it shows that mail item's details and the appended-message
@@ -121,8 +120,8 @@ Partial Public Class frmP4TMain
             ' Row 0 of the sorted view is taken as the earliest message, so the view must hold at
             ' least one row. If it is empty, the exception goes to the handler in
             ' frmP4TMain_Shown.
-            dvw = dsCorrespondence.SortedMessagesDataView()(0)
-            lblSummary4a.Text = "From " & dvw("From") & " sent on " & dvw("SentOn")
+            drvEarliest = dsCorrespondence.SortedMessagesDataView()(0)
+            lblSummary4a.Text = "From " & drvEarliest("From") & " sent on " & drvEarliest("SentOn")
             lblSummary5.Text = "Latest message:"
             lblSummary5a.Text = "From " & dsCorrespondence.LastSortedMessage("From") & " sent on " & dsCorrespondence.LastSortedMessage("SentOn")
         Else

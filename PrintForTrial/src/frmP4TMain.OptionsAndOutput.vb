@@ -13,15 +13,14 @@ Partial Public Class frmP4TMain
 #Region "Intro and Title"
 
     Private Sub SetTitleToReflectOptionButtons()
-        Const blnTRUE As Boolean = True
         Try
-            If optUseDefaultTitle.Checked = blnTRUE Then
+            If optUseDefaultTitle.Checked Then
                 PfTOptions.SelectedTitleText = _DefaultTitle
                 txtUserDefinedTitle.Enabled = False
-            ElseIf optUserDefinedTitle.Checked = blnTRUE Then
+            ElseIf optUserDefinedTitle.Checked Then
                 PfTOptions.SelectedTitleText = txtUserDefinedTitle.Text
                 txtUserDefinedTitle.Enabled = True
-            ElseIf optUseEmailSubjectAsTitle.Checked = blnTRUE Then
+            ElseIf optUseEmailSubjectAsTitle.Checked Then
                 PfTOptions.SelectedTitleText = lblEmailSubject.Text
                 txtUserDefinedTitle.Enabled = False
             End If
@@ -73,7 +72,7 @@ Partial Public Class frmP4TMain
         SetTitleToReflectOptionButtons()
     End Sub
 
-    Private Sub optDefaultIntroduction_CheckedChanged(sender As Object, e As EventArgs) Handles optUseUserDefinedIntroduction.CheckedChanged
+    Private Sub optUseUserDefinedIntroduction_CheckedChanged(sender As Object, e As EventArgs) Handles optUseUserDefinedIntroduction.CheckedChanged
         ' Ignored until blnFormLoaded is set, so restoring saved options does not move focus to
         ' the text box. Only the user-defined radio is wired, but unchecking it also raises
         ' CheckedChanged, so switching back is still seen.
@@ -149,8 +148,8 @@ Partial Public Class frmP4TMain
             Log.BlankLine()
             Log.Record("***** User clicked Copy button *****")
             ' Select all has to come before Copy so the whole preview goes to the clipboard.
-            WebBrowser1.Document.ExecCommand("SelectAll", True, Nothing)
-            WebBrowser1.Document.ExecCommand("Copy", True, Nothing)
+            WebBrowserForPreview.Document.ExecCommand("SelectAll", True, Nothing)
+            WebBrowserForPreview.Document.ExecCommand("Copy", True, Nothing)
         Else
             MessageBox.Show("This feature is only availble when PfT is licenced", "PfT Evaluation")
         End If
@@ -184,8 +183,7 @@ Partial Public Class frmP4TMain
     End Sub
 
     Private Sub NotifyUserOfItemsSelected()
-        Dim strTitle As String = "Check selected messages"
-        strTitle = SelectedCorrespondence.dsCorrespondence.SelectedMessagesTitle
+        Dim strTitle As String = SelectedCorrespondence.dsCorrespondence.SelectedMessagesTitle
 
         Dim strMessage As New StringBuilder
 
@@ -231,7 +229,7 @@ Partial Public Class frmP4TMain
 
     Private Sub SetFeedbackLabelToShowEvaluationStatusIfNecessary()
 
-        RadButtonLicence.Visible = Not oLicence.Licenced
+        btnRegister.Visible = Not oLicence.Licenced
         If oLicence.Licenced Then
             lblOutputFeedback.BackColor = Drawing.Color.Transparent
             lblOutputFeedback.Text = ""
@@ -414,8 +412,7 @@ Partial Public Class frmP4TMain
                         ' The previous print's browser is disposed first.
                         WebBrowserForPrinting.Dispose()
                         WebBrowserForPrinting = New WebBrowser()
-                        Dim strHtml As String = HTMLBuilder.HTMLCustomisedDoc()
-                        WebBrowserForPrinting.DocumentText = strHtml
+                        WebBrowserForPrinting.DocumentText = HTMLBuilder.HTMLCustomisedDoc()
 
                     Case Else
                         Output.AsFile(String.Empty, lblOutputFeedback)
@@ -446,14 +443,14 @@ Partial Public Class frmP4TMain
         ' The DocumentCompleted handler turns AllowNavigation off after each load. Setting
         ' DocumentText is itself a navigation, so it has to be turned back on first or the new
         ' preview would not load.
-        WebBrowser1.AllowNavigation = True
-        WebBrowser1.DocumentText = HTMLBuilder.HTMLCustomisedDoc()
+        WebBrowserForPreview.AllowNavigation = True
+        WebBrowserForPreview.DocumentText = HTMLBuilder.HTMLCustomisedDoc()
     End Sub
 
     Private Function ThereIsContentSelected() As Boolean
         ' At least one of the cover page or the messages must be ticked for there to be any
         ' output.
-        If Not chkCoverPage2.Checked And Not chkPrintMessages.Checked Then
+        If Not chkPrintCoverPage.Checked And Not chkPrintMessages.Checked Then
             Dim strMsg As New StringBuilder
             strMsg.AppendLine("Neither the Include Cover Page tick box nor the Include Selected Messages tick box are ticked so there is nothing to show.")
             strMsg.AppendLine()
@@ -472,7 +469,7 @@ Partial Public Class frmP4TMain
         End If
     End Sub
 
-    Private Sub WebBrowser1_DocumentCompleted(ByVal sender As Object, ByVal e As System.Windows.Forms.WebBrowserDocumentCompletedEventArgs) Handles WebBrowser1.DocumentCompleted, WebBrowserForPrinting.DocumentCompleted
+    Private Sub WebBrowser_DocumentCompleted(ByVal sender As Object, ByVal e As System.Windows.Forms.WebBrowserDocumentCompletedEventArgs) Handles WebBrowserForPreview.DocumentCompleted, WebBrowserForPrinting.DocumentCompleted
 
         ' Ignored until blnFormLoaded is set, so a document loaded before then is not printed or
         ' counted.
@@ -480,7 +477,7 @@ Partial Public Class frmP4TMain
             Dim objBrowser As WebBrowser = CType(sender, WebBrowser)
 
             UseWaitCursor = True
-            WebBrowser1.AllowNavigation = False
+            WebBrowserForPreview.AllowNavigation = False
             Try
                 ' Fewer than 15 characters of document text is treated as no document having been
                 ' built, so nothing is printed or counted.
@@ -546,7 +543,7 @@ Partial Public Class frmP4TMain
         PfTOptions.SetProcessOptionsToDefaultFirstTimePerSession()
 
         ' tab Content
-        chkCoverPage2.Checked = PfTOptions.IncludeCoverPageInOutput()
+        chkPrintCoverPage.Checked = PfTOptions.IncludeCoverPageInOutput()
         chkIncludeAttachmentsInDocument.Checked = PfTOptions.IncludeAttachmentsInDocument()
         chkHyperlinks.Checked = PfTOptions.AddHyperlinks
         chkNewPage.Checked = PfTOptions.UsePagebreaks

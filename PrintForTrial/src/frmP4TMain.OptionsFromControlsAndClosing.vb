@@ -37,12 +37,12 @@ Partial Public Class frmP4TMain
         PfTOptions.HeaderWord = txtHeaderWord.Text
         PfTOptions.PrintAttachments = chkPrintAttachments.Checked
         PfTOptions.IncludeAttachmentsInDocument = chkIncludeAttachmentsInDocument.Checked
-        PfTOptions.IncludeCoverPageInOutput = chkCoverPage2.Checked
+        PfTOptions.IncludeCoverPageInOutput = chkPrintCoverPage.Checked
         PfTOptions.IncludeMessagesInOutput = chkPrintMessages.Checked
         PfTOptions.RemoveDivs = chkRemoveDivs.Checked
         PfTOptions.SelectedFileOrganisation = SetFileOrganisation()
         PfTOptions.SelectedHeaderFormat = SetHeaderFormatOption()
-        If optUseDefaultIntroduction.Checked Then PfTOptions.SelectedIntroOption = 0
+        If optUseDefaultIntroduction.Checked Then PfTOptions.SelectedIntroOption = PfTOptions.IntroOption.Default
         ' SetIntroduction and SetTitle also set SelectedIntroOption and SelectedTitleOption.
         PfTOptions.SelectedIntroText = SetIntroduction()
         ' This must come before the licence check below, which reads SelectedOutputType.
@@ -64,9 +64,8 @@ Partial Public Class frmP4TMain
         PfTOptions.UserDefinedTitle = txtUserDefinedTitle.Text
         PfTOptions.UserDefinedIntro = txtUserDefinedIntro.Text
         PfTOptions.UseEmailSubjectAsTitle = optUseEmailSubjectAsTitle.Checked
-        ' These two hold the Boolean as the text "True" or "False".
-        PfTOptions.UseUserDefinedIntro = optUseUserDefinedIntroduction.Checked.ToString
-        PfTOptions.UseUserDefinedTitle = optUserDefinedTitle.Checked.ToString
+        PfTOptions.UseUserDefinedIntro = optUseUserDefinedIntroduction.Checked
+        PfTOptions.UseUserDefinedTitle = optUserDefinedTitle.Checked
 
         PfTOptions.LogOutputOptions()
     End Sub
@@ -246,7 +245,7 @@ Partial Public Class frmP4TMain
     ''' Once the steps below run, the Windows default printer and the browser header and footer go
     ''' back to their earlier values, which can happen before a queued print job has used them.
     ''' </summary>
-    Private Sub Print4TrialTabbedRadForm_FormClosing(ByVal sender As System.Object, _
+    Private Sub frmP4TMain_FormClosing(ByVal sender As System.Object, _
     ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
         If PfTOptions.SelectedOutputType = PfTOptions.OutputType.Print Then
             Dim mb As New System.Text.StringBuilder

@@ -15,7 +15,7 @@ Partial Class frmP4TMain
 
 #Region "Cover Page Tab"
 
-    Friend WithEvents lblCover As System.Windows.Forms.Label
+    Friend WithEvents lblLoadIntro As System.Windows.Forms.Label
 
     Friend WithEvents grpCorrespondenceOverview As System.Windows.Forms.GroupBox
     Friend WithEvents lblSummary5a As System.Windows.Forms.Label
@@ -65,7 +65,7 @@ Partial Class frmP4TMain
 
 #Region "Preview Tab"
 
-    Friend WithEvents WebBrowser1 As System.Windows.Forms.WebBrowser
+    Friend WithEvents WebBrowserForPreview As System.Windows.Forms.WebBrowser
     Friend WithEvents lblPreview As System.Windows.Forms.Label
 
 #End Region

@@ -136,7 +136,7 @@ Partial Public Class frmP4TMain
                     Log.Record("***** User clicked Preview tab *****")
 
                     ' Make sure text is selected
-                    If chkCoverPage2.Checked = False And chkPrintMessages.Checked = False Then
+                    If chkPrintCoverPage.Checked = False And chkPrintMessages.Checked = False Then
                         ' Exit Sub leaves the Preview tab showing without producing output.
                         MessageBox.Show("No content has been selected. Please go to the Output tab and select what you what to be included.", _
                                         "PfT: No content selected")
@@ -202,14 +202,13 @@ Partial Public Class frmP4TMain
     End Sub
 
     ''' <summary>
-    ''' The checkbox Name holds the message number (see AddTabPageForEachAppendedMessage), which is
+    ''' The checkbox Name holds the message number (see AddTabPageForMessage), which is
     ''' the key used to find the message row. The exact type test matches only plain CheckBox
     ''' controls, not the WebBrowser that shares the same Name.
     ''' </summary>
     Private Sub UpdateMessageTableToMatchMessagesSelectedInTabs()
 
-        For Each item In messagesTabControl.TabPages
-            Dim tp As TabPage = DirectCast(item, TabPage)
+        For Each tp As TabPage In messagesTabControl.TabPages
             For Each item2 As Control In tp.Controls
                 If item2.GetType Is GetType(CheckBox) Then
                     Dim chk As CheckBox = DirectCast(item2, CheckBox)
@@ -234,7 +233,7 @@ Partial Public Class frmP4TMain
     End Sub
 
 
-    Private Sub RadButtonLicence_Click(ByVal sender As Object, ByVal e As EventArgs) Handles RadButtonLicence.Click
+    Private Sub btnRegister_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnRegister.Click
         RequestLicenceRegistration()
     End Sub
 
@@ -393,7 +392,7 @@ Partial Public Class frmP4TMain
             For Each drv As DataRowView In SelectedCorrespondence.dsCorrespondence.SortedMessagesDataView
                 ' Attachment rows get no tab.
                 If Not drv("To").ToString.StartsWith("Attachment") Then
-                    AddTabPageForEachAppendedMessage(CInt(drv("Number")), drv)
+                    AddTabPageForMessage(CInt(drv("Number")), drv)
                 End If
             Next
 
@@ -404,20 +403,20 @@ Partial Public Class frmP4TMain
 
     End Sub
 
-    Private Sub AddTabPageForEachAppendedMessage(ByVal m As Integer, ByVal drv As DataRowView)
+    Private Sub AddTabPageForMessage(ByVal messageNumber As Integer, ByVal drv As DataRowView)
         ' add tabpage for each email and add find the email part of the correspondence and add it to the tab as html
 
         Dim tp As New TabPage
-        tp.Name = "tab" & m
-        tp.Text = "Message " & m.ToString
+        tp.Name = "tab" & messageNumber
+        tp.Text = "Message " & messageNumber.ToString
         messagesTabControl.Controls.Add(tp)
 
         ' Add checkbox
         Dim chk As New CheckBox
         ' This number is the lookup key for UpdateMessageTableToMatchMessagesSelectedInTabs and
         ' GetChkBoxforMatchingMessage.
-        chk.Name = m
-        chk.Text = "Include this message (" & m.ToString & ")"
+        chk.Name = messageNumber
+        chk.Text = "Include this message (" & messageNumber.ToString & ")"
         chk.Width = 300
         chk.Checked = CBool(drv("Selected"))
         chk.Tag = drv("From").ToString
@@ -426,7 +425,7 @@ Partial Public Class frmP4TMain
         ' Add webbrowser to that tab
         Dim objWebBrowser As New WebBrowser
         tp.Controls.Add(objWebBrowser)
-        objWebBrowser.Name = m
+        objWebBrowser.Name = messageNumber
         ' The browser sits below the checkbox and fills the rest of the page. The anchors keep it
         ' filling the page on resize.
         objWebBrowser.Top = tp.ClientRectangle.Top + chk.Height
@@ -564,7 +563,7 @@ Partial Public Class frmP4TMain
     End Sub
 
 
-    Private Sub ChkShowOnlySelected_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkShowOnlySelected.Click
+    Private Sub chkShowOnlySelected_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkShowOnlySelected.Click
         If chkShowOnlySelected.Checked Then
             CorrespondenceBindingSource.Filter = "[Selected]=True"
         Else
@@ -635,12 +634,12 @@ Partial Public Class frmP4TMain
             Case SelectAllAttachments
 
                 ' Should any attachments to be ignored (e.g. TNEF, email/msg, spreadsheets)
-                Dim i As Short
+                Dim ineligibleCount As Short
                 ' The count returned is the number of attachments left unselected as ineligible.
                 ' The message appears only when it is above zero.
-                i = SelectedCorrespondence.dsCorrespondence.SelectAllEligibleAttachments
-                If i > 0 Then
-                    MessageBox.Show(InelligibleAttachmentMessage(i), _
+                ineligibleCount = SelectedCorrespondence.dsCorrespondence.SelectAllEligibleAttachments
+                If ineligibleCount > 0 Then
+                    MessageBox.Show(IneligibleAttachmentMessage(ineligibleCount), _
                                     "PfT: Attachments")
                 End If
                 btn.Text = DeSelectAllAttachments
@@ -657,7 +656,7 @@ Partial Public Class frmP4TMain
     ''' <summary>
     ''' A count of 1 gets singular wording; any other count gets plural.
     ''' </summary>
-    Private Function InelligibleAttachmentMessage(ByVal count As Integer) As String
+    Private Function IneligibleAttachmentMessage(ByVal count As Integer) As String
         Dim sb As New Text.StringBuilder
         If count = 1 Then
             sb.AppendLine("An attachment was found that was not suitable for automatic selection.")

@@ -12,7 +12,7 @@ Partial Class frmP4TMain
     Friend WithEvents chkHyperlinks As System.Windows.Forms.CheckBox
     Friend WithEvents chkNewPage As System.Windows.Forms.CheckBox
     Friend WithEvents chkPrintMessages As System.Windows.Forms.CheckBox
-    Friend WithEvents chkCoverPage2 As System.Windows.Forms.CheckBox
+    Friend WithEvents chkPrintCoverPage As System.Windows.Forms.CheckBox
     Friend WithEvents Label7 As System.Windows.Forms.Label
     Friend WithEvents grpNavigation As System.Windows.Forms.GroupBox
     Friend WithEvents panSpacer As System.Windows.Forms.Panel
@@ -25,9 +25,9 @@ Partial Class frmP4TMain
     Friend WithEvents Label12 As System.Windows.Forms.Label
     Friend WithEvents Label10 As System.Windows.Forms.Label
     Friend WithEvents Label8 As System.Windows.Forms.Label
-    Friend WithEvents CheckBox1 As System.Windows.Forms.CheckBox
+    Friend WithEvents chkBookmarks As System.Windows.Forms.CheckBox
     ''' <summary>
-    ''' A second WebBrowser, separate from WebBrowser1. Each control keeps its own loaded document,
+    ''' A second WebBrowser, separate from WebBrowserForPreview. Each control keeps its own loaded document,
     ''' so loading one leaves the other unchanged.
     ''' </summary>
     Friend WithEvents WebBrowserForPrinting As System.Windows.Forms.WebBrowser

@@ -113,7 +113,7 @@ Public Class AddinTests
         Using LicenceService.LicenceServiceStandIn.Start(8766)
             RegManager.Write("LicenceServiceUrl", "http://127.0.0.1:8766")
             Dim frm = OpenForm()
-            ClickOn(frm.RadButtonLicence)
+            ClickOn(frm.btnRegister)
             Assert.False(LicenceModule.oLicence.Licenced)
             Assert.False(LicenceModule.oLicence.ProblemCallingWebService)
         End Using
@@ -124,7 +124,7 @@ Public Class AddinTests
         RegManager.Write("LicenceServiceUrl", "http://127.0.0.1:1")
         Dim frm = OpenForm()
         Using closer As New DialogCloser("Yes")
-            ClickOn(frm.RadButtonLicence)
+            ClickOn(frm.btnRegister)
             Assert.Contains("Registration Service", closer.Titles)
         End Using
         Assert.False(LicenceModule.oLicence.Licenced)

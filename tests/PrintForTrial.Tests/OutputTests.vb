@@ -41,7 +41,7 @@ Public Class OutputTests
         Using New Answers(DialogResult.OK)
             frm = addin.OnPrintForTrialClick()
             AddinTests.Pump(Function() frm.grpCorrespondenceOverview.Visible)
-            frm.chkCoverPage2.Checked = True
+            frm.chkPrintCoverPage.Checked = True
             frm.chkPrintMessages.Checked = True
             frm.chkHyperlinks.Checked = True
             frm.optUseDefaultTitle.Checked = True

@@ -153,7 +153,7 @@ Public Class TabJobTests
     <Fact>
     Public Sub PreviewWithNothingTickedSaysSoAndBuildsNothing()
         Dim frm = fx.OpenForm()
-        frm.chkCoverPage2.Checked = False
+        frm.chkPrintCoverPage.Checked = False
         frm.chkPrintMessages.Checked = False
         Assert.Equal({"PfT: No content selected"}, Dialogs(Sub() Go(frm, frm.tabPreview)))
         Assert.False(frm.btnCopy.Visible)

@@ -593,21 +593,21 @@ namespace CyviTia.AddinUtils
             if (element.Contains(attributeName))
             {
                 var attribute = element.Substring(element.IndexOf(attributeName));
-                var filenameWithQuotes = StringExtensions.TextWithinFirstSetOfQuotes(attribute);
+                var filenameInQuotes = StringExtensions.TextWithinFirstSetOfQuotes(attribute);
 
-                if (filenameWithQuotes.Contains("cid"))
+                if (filenameInQuotes.Contains("cid"))
                 {
-                    string contentID = filenameWithQuotes.Substring(4);
-                    filenameWithQuotes = SelectedCorrespondence.AttachmentFileNameFromCID(contentID);
+                    string contentID = filenameInQuotes.Substring(4);
+                    filenameInQuotes = SelectedCorrespondence.AttachmentFileNameFromCID(contentID);
                 }
 
-                if (filenameWithQuotes.ContainsImageFileExtension())
+                if (filenameInQuotes.ContainsImageFileExtension())
                 {
-                    filenameWithQuotes = filenameWithQuotes.Substring(0, filenameWithQuotes.IndexOfEndOfImageFileName());
+                    filenameInQuotes = filenameInQuotes.Substring(0, filenameInQuotes.IndexOfEndOfImageFileName());
                 }
-                if (FileExistsInTempFolder(filenameWithQuotes))
+                if (FileExistsInTempFolder(filenameInQuotes))
                 {                                   
-                    return filenameWithQuotes;
+                    return filenameInQuotes;
                 }
                 else return string.Empty;
             }
@@ -649,10 +649,10 @@ namespace CyviTia.AddinUtils
 
             if (string.IsNullOrEmpty(fileName))
             {
-                var fileNameWithQuotes = StringExtensions.TextWithinFirstSetOfQuotes(element);
-                if (fileNameWithQuotes.Contains("_files/"))
+                var fileNameInQuotes = StringExtensions.TextWithinFirstSetOfQuotes(element);
+                if (fileNameInQuotes.Contains("_files/"))
                 {
-                    fileName = fileNameWithQuotes.Substring(fileNameWithQuotes.IndexOf("_files/") + 7);
+                    fileName = fileNameInQuotes.Substring(fileNameInQuotes.IndexOf("_files/") + 7);
                 }
                 return fileName;
             }
@@ -874,7 +874,7 @@ namespace CyviTia.AddinUtils
             {
                 string startLeft = string.Empty;
                 string endLeft = string.Empty;
-                string filenameWithQuotes = string.Empty;
+                string filenameInQuotes = string.Empty;
                 string newElement = string.Empty;
 
                 string finalSrcPart = string.Empty;
@@ -887,11 +887,11 @@ namespace CyviTia.AddinUtils
                     finalSrcPart = element.Substring(element.IndexOf("src="));
 
                     
-                    filenameWithQuotes = finalSrcPart.TextWithinFirstSetOfQuotes();
+                    filenameInQuotes = finalSrcPart.TextWithinFirstSetOfQuotes();
 
                     if (endLeft.Contains("="))   // ie it's a path which contains an equals sign.
                     {
-                        endLeft = element.Substring(startLeft.Length + filenameWithQuotes.Length + 6);     // To image references in alt, border, height etc, if any.
+                        endLeft = element.Substring(startLeft.Length + filenameInQuotes.Length + 6);     // To image references in alt, border, height etc, if any.
                     }
 
                     if (!path.Contains(Mail.FilesFolderPath()))

@@ -210,7 +210,7 @@ namespace CyviTia.AddinUtils
 
                 string fileName = UserSelectedOutputFolderPath + @"\" + Utils.GetFilenameWithoutIllegalCharacters(PfTOptions.SelectedTitleText + ".doc");
                 oDoc = ProcessAsSingleWordFileWithAttachments(oWord, fileName);
-                oDoc = WordUtils.DocumentWithSinglespacingAndSpaceBeforeAndAfterParagraphaRemoved(oDoc);
+                oDoc = WordUtils.DocumentWithSingleSpacingAndSpaceBeforeAndAfterParagraphsRemoved(oDoc);
                 if (PfTOptions.ShowPageNumbering)
                 {
                     oDoc = WordUtils.AddPageNumbersToDoc(oDoc, PfTOptions.SelectedTitleText);
@@ -252,7 +252,7 @@ namespace CyviTia.AddinUtils
 
                 FeedbackAndLog("Creating new Word document: " + outputFullName);
                 oDoc = ProcessAsSingleWordFileWithAttachments(oWord, outputFullName);
-                oDoc = WordUtils.DocumentWithSinglespacingAndSpaceBeforeAndAfterParagraphaRemoved(oDoc);
+                oDoc = WordUtils.DocumentWithSingleSpacingAndSpaceBeforeAndAfterParagraphsRemoved(oDoc);
                 if (PfTOptions.ShowPageNumbering)
                 {
                     oDoc = WordUtils.AddPageNumbersToDoc(oDoc, PfTOptions.SelectedTitleText);
@@ -1008,7 +1008,7 @@ namespace CyviTia.AddinUtils
         private static void CreateWordFile(Word.Application oWord, string outputFilePath, string htmlFilePath)
         {
             Word.Document oDoc = WordDocFromHtmlFile(oWord, htmlFilePath);
-            oDoc = WordUtils.DocumentWithSinglespacingAndSpaceBeforeAndAfterParagraphaRemoved(oDoc);
+            oDoc = WordUtils.DocumentWithSingleSpacingAndSpaceBeforeAndAfterParagraphsRemoved(oDoc);
 
             try
             {
@@ -1048,7 +1048,7 @@ namespace CyviTia.AddinUtils
             try
             {
                 oDoc = WordDocFromHtmlFile(oWord, htmlFilePath);
-                oDoc = WordUtils.DocumentWithSinglespacingAndSpaceBeforeAndAfterParagraphaRemoved(oDoc);
+                oDoc = WordUtils.DocumentWithSingleSpacingAndSpaceBeforeAndAfterParagraphsRemoved(oDoc);
 
                 // Unlike the single-file export, this does not open each PDF after export, so many
                 // per-message files do not each launch a viewer.

@@ -281,14 +281,14 @@ namespace CyviTia.AddinUtils
 
                     if (item is MeetingItem)
                     {
-                        MeetingItem mail = (MeetingItem)item;
-                        Log.Record("Meeting item: " + mail.Subject);
+                        MeetingItem meeting = (MeetingItem)item;
+                        Log.Record("Meeting item: " + meeting.Subject);
                     }
                     Log.Clear();
                 }
-                catch (Exception x)
+                catch (Exception ex)
                 {
-                    ErrorHandler.Handle(x, "", "");
+                    ErrorHandler.Handle(ex, "", "");
                 }
             }
         }

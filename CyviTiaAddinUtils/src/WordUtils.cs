@@ -209,7 +209,7 @@ namespace CyviTia.AddinUtils
         /// Gives every paragraph single line spacing and no space before or after, so the pages
         /// made from HTML are as compact as the preview.
         /// </summary>
-        public static Document DocumentWithSinglespacingAndSpaceBeforeAndAfterParagraphaRemoved(Document oDoc)
+        public static Document DocumentWithSingleSpacingAndSpaceBeforeAndAfterParagraphsRemoved(Document oDoc)
         {
             try
             {

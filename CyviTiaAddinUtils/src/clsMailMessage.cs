@@ -733,13 +733,13 @@ namespace CyviTia.AddinUtils
                     try
                     {
                         strFileName = a.FileName;
-                        clsAttachment ag = new clsAttachment();
-                        ag.DisplayName = a.DisplayName;
-                        ag.FileExtension = System.IO.Path.GetExtension(a.FileName);
-                        ag.FilePath = a.FileName; // The file name isn't changed when only the path changes
-                        ag.IsNotEmbedded = !Mail.AttachmentIsEmbedded(a);
-                        ag.TempFolderID = TempFolderID;
-                        Attachments.Add(ag);
+                        clsAttachment attachmentDetails = new clsAttachment();
+                        attachmentDetails.DisplayName = a.DisplayName;
+                        attachmentDetails.FileExtension = System.IO.Path.GetExtension(a.FileName);
+                        attachmentDetails.FilePath = a.FileName; // The file name isn't changed when only the path changes
+                        attachmentDetails.IsNotEmbedded = !Mail.AttachmentIsEmbedded(a);
+                        attachmentDetails.TempFolderID = TempFolderID;
+                        Attachments.Add(attachmentDetails);
                     }
                     catch (Exception ex)
                     {

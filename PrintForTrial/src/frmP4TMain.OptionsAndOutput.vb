@@ -172,6 +172,9 @@ Partial Public Class frmP4TMain
 
         Log.Record("***** User clicked Output tab *****")
 
+        ' As for the preview, the output holds the selected messages only.
+        SelectedCorrespondence.dsCorrespondence.SelectedMessagesOnly = True
+
         NotifyUserOfItemsSelected()
         SetupComboForCsvFilter()
         SetPrintAttachmentsCheckbox()

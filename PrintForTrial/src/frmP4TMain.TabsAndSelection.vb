@@ -101,7 +101,7 @@ Partial Public Class frmP4TMain
                     Log.Record("***** User clicked Select Messages tab *****")
 
                     ' The grid must show every message, selected or not, so the user can tick
-                    ' them. The Preview tab switches this back to True.
+                    ' them. The Preview and Output tabs switch this back to True.
                     SelectedCorrespondence.dsCorrespondence.SelectedMessagesOnly = False
 
                     CorrespondenceBindingSource.DataSource = SelectedCorrespondence.dsCorrespondence.SortedMessagesDataView

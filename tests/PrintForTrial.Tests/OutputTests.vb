@@ -127,7 +127,12 @@ Public Class OutputTests
         frm.cmboFileNameFormat.Text = PfTOptions.FileNameFormatYYYYMMDDSenderName
         frm.chkCSV.Checked = True
         frm.chkNewPage.Checked = True
+        ' Carol's message is deselected after a visit to the grid, which shows every message.
+        frm.TabControl1.SelectedTab = frm.tabMessagesGrid
         SelectedCorrespondence.dsCorrespondence.SetSelectedValueOfMessagesFrom("Carol White", False)
+        Using New Answers(DialogResult.OK)
+            frm.TabControl1.SelectedTab = frm.tabOutput
+        End Using
         Dim attachment = "2024-03-11 at 09꞉00 Attachment from Jane Smith꞉ draft-contract.txt"
         Dim folders As New List(Of String)
         For Each run In {(frm.btnHTML, ".html"), (frm.btnWord, ".doc"), (frm.btnPDF, ".pdf")}
@@ -137,6 +142,11 @@ Public Class OutputTests
 
             Dim message = IO.Path.Combine(folders.Last, "2024-03-11 09꞉00 from Jane Smith" & run.Item2)
             Assert.Equal({"CoverPage" & run.Item2, IO.Path.GetFileName(message), attachment, "Message List.csv"}.OrderBy(Function(f) f, StringComparer.Ordinal), Files(folders.Last))
+            ' The cover page's message list names the selected messages only (Carol's was sent at 16:45).
+            Dim cover = IO.Path.Combine(folders.Last, "CoverPage" & run.Item2)
+            Dim coverText = If(run.Item2 = ".pdf", PdfText(cover), IO.File.ReadAllText(cover))
+            InOrder(coverText, "Message List", "09:00", "14:30", "10:15")
+            Assert.DoesNotContain("16:45", coverText)
             Dim text = If(run.Item2 = ".pdf", PdfText(message), Net.WebUtility.HtmlDecode(IO.File.ReadAllText(message)))
             Assert.Contains("Please find attached the draft contract", text)
             Assert.Contains(If(run.Item2 = ".pdf", "Attachment from Jane Smith", "<a href=""" & attachment & """>"), text)
